@@ -1,0 +1,4 @@
+Namespace EntityObjects
+
+
+End Namespace
