@@ -1,5 +1,4 @@
 Imports System.Data.SqlClient
-Imports LORVAVEX.MINETRA.Satelites.eRevMaxCore.DataAccess
 Imports LORVAVEX.PROCNASA.DataAccess
 
 Namespace BusinessLayer
@@ -35,7 +34,7 @@ Namespace BusinessLayer
         Private Sub ProcessReservaciones()
             Dim Response As String = ""
             Try
-                Dim TPV As New DataAccess.CLS_ReservacionesTCBAL
+                Dim TPV As New CLS_ReservacionesTCBAL
                 Dim INFOTIPO As New List(Of EntityObjects.CLS_ReservacionesTCINFO)
                 INFOTIPO = TPV.GetReservasPendientes(HotelCode)
                 For Each item In INFOTIPO
@@ -45,7 +44,7 @@ Namespace BusinessLayer
                         Continue For
                     End If
 
-                    Dim HotelInfoBAL As New DataAccess.CLS_HotelTCBAL
+                    Dim HotelInfoBAL As New CLS_HotelTCBAL
                     ' This local variable shadows the HotelInfo field, so the defaults here come
                     ' from the item's own hotel, not from the HotelCode property.
                     Dim HotelInfo As New EntityObjects.CLS_HotelTCInfo
@@ -61,13 +60,13 @@ Namespace BusinessLayer
                     item.RatePlanCode = RatePlanActual
 
                     'Validate
-                    Dim BALInvTypeTrans As New DataAccess.CLS_InvTypeCodeTCBAL
+                    Dim BALInvTypeTrans As New CLS_InvTypeCodeTCBAL
                     Dim IsInvTypeCodeExists = BALInvTypeTrans.InvTypeCodeExists(item.HotelCode, item.RoomTypeCode)
                     If Not IsInvTypeCodeExists Then
                         item.RoomTypeCode = HotelInfo.DefaultRoom
                     End If
 
-                    Dim BALRatePlanTrans As New DataAccess.CLS_RatePlanTCBAL
+                    Dim BALRatePlanTrans As New CLS_RatePlanTCBAL
                     Dim IsRatePlanExists = BALRatePlanTrans.RatePlanExists(item.HotelCode, item.RatePlanCode)
                     If Not IsRatePlanExists Then
                         item.RatePlanCode = HotelInfo.DefaultRatePlan
@@ -127,7 +126,7 @@ Namespace BusinessLayer
                         End If
 
                         'Validate
-                        Dim BALInvTypeTrans2 As New DataAccess.CLS_InvTypeCodeTCBAL
+                        Dim BALInvTypeTrans2 As New CLS_InvTypeCodeTCBAL
                         ' Defaults are applied again because the codes were just restored. The
                         ' inventory entry below must carry the room code that was sent.
                         Dim IsInvTypeCodeExists2 = BALInvTypeTrans2.InvTypeCodeExists(item.HotelCode, item.RoomTypeCode)
@@ -135,7 +134,7 @@ Namespace BusinessLayer
                             item.RoomTypeCode = HotelInfo.DefaultRoom
                         End If
 
-                        Dim BALRatePlanTrans2 As New DataAccess.CLS_RatePlanTCBAL
+                        Dim BALRatePlanTrans2 As New CLS_RatePlanTCBAL
                         Dim IsRatePlanExists2 = BALRatePlanTrans2.RatePlanExists(item.HotelCode, item.RatePlanCode)
                         If Not IsRatePlanExists2 Then
                             item.RatePlanCode = HotelInfo.DefaultRatePlan
@@ -143,7 +142,7 @@ Namespace BusinessLayer
 
                         Dim INVInfo As New EntityObjects.CLS_InventarioTCINFO
                         Dim INVInfoLast As New EntityObjects.CLS_InventarioTCINFO
-                        Dim INVBal As New DataAccess.CLS_InventarioTCBAL
+                        Dim INVBal As New CLS_InventarioTCBAL
                         INVInfoLast = INVBal.GetLastEntity(item.UniqueID)
                         ' When the last inventory entry for this UniqueID differs in dates or room
                         ' type, it is flagged with Estatus 1, the same value the new entry gets.
@@ -238,7 +237,7 @@ Namespace BusinessLayer
 
         Private Sub ProcessInventory()
             Try
-                Dim TPV As New DataAccess.CLS_InventarioTCBAL
+                Dim TPV As New CLS_InventarioTCBAL
                 TPV.FrontMinetra = FrontMinetra
                 ' The first failure ends the loop and is rethrown with this method's name.
                 For Each item In TPV.GetInventarioPendiente(HotelCode)
@@ -253,7 +252,7 @@ Namespace BusinessLayer
         End Sub
 
         Private Sub ProcessRestriction()
-            Dim TPV As New DataAccess.CLS_RestrictionTCBAL
+            Dim TPV As New CLS_RestrictionTCBAL
             For Each item In TPV.GetRestrictionPendiente(HotelCode)
                 ' Each item has its own handler, so a failure is reported and the next item still
                 ' runs, unlike ProcessInventory, which stops at the first failure.
@@ -270,7 +269,7 @@ Namespace BusinessLayer
         End Sub
 
         Private Sub ProcessLOS()
-            Dim TPV As New DataAccess.CLS_LOSTCBAL
+            Dim TPV As New CLS_LOSTCBAL
             For Each item In TPV.GetLOSPendiente(HotelCode)
                 ' Failures are handled per item, in the same way as ProcessRestriction.
                 Try
@@ -287,7 +286,7 @@ Namespace BusinessLayer
         End Sub
 
         Private Sub ProcessRatePlan()
-            Dim TPV As New DataAccess.CLS_RatePlanTCBAL
+            Dim TPV As New CLS_RatePlanTCBAL
             For Each item In TPV.GetRatePlanPendiente(HotelCode)
                 ' Failures are handled per item, in the same way as ProcessRestriction.
                 Try
@@ -329,7 +328,7 @@ Namespace BusinessLayer
 
         Private Async Function ProcessReservationBackEnd() As Task
             Try
-                Dim TPV As New DataAccess.CLS_ReservacionesTCBAL
+                Dim TPV As New CLS_ReservacionesTCBAL
                 Dim INFOTIPO As List(Of EntityObjects.CLS_ReservacionesTCINFO)
 
                 Dim utilities As New FrontWinForms.Classes.CLS_Utilerias
@@ -693,7 +692,7 @@ Namespace BusinessLayer
                 ' The numbered messages 1 to 11 mark progress through each row.
                 MOD_Interfase.SetNewMensaje("1", ServiceWindows)
 
-                Dim TPV As New DataAccess.CLS_InventarioTCBAL
+                Dim TPV As New CLS_InventarioTCBAL
                 TPV.FrontMinetra = FrontMinetra
                 Dim paramsRpt As New List(Of Hashtable) From {
                     New Hashtable From {
@@ -796,7 +795,7 @@ Namespace BusinessLayer
         ''' </summary>
         Public Async Sub Process() Implements IProcessInterfase.Process
             Try
-                Dim HotelInfoBAL As New DataAccess.CLS_HotelTCBAL
+                Dim HotelInfoBAL As New CLS_HotelTCBAL
                 HotelInfo = New EntityObjects.CLS_HotelTCInfo
 
                 Dim utilities As New FrontWinForms.Classes.CLS_Utilerias

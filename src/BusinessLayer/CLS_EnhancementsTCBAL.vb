@@ -1,0 +1,56 @@
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
+Imports LORVAVEX.MINETRA.Satelites.eRevMaxCore.DataLayer
+Imports LORVAVEX.MINETRA.Satelites.eRevMaxCore.EntityObjects
+Imports LORVAVEX.PROCNASA
+Namespace BusinessLayer
+    ''' <summary>
+    ''' Services added to the reservations (book Enhancements).
+    ''' </summary>
+    Public Class CLS_EnhancementsTCBAL
+        Public Const BookName As String = CLS_EnhancementsTCDAL.BookName
+        Public Const SubSetName As String = "SubSet-" & BookName
+        Public Const TemplateVersion As String = "1.0.0.0"
+#Region "Construtores"
+        Private m_EntityObjectDAL As New CLS_EnhancementsTCDAL
+        Public Sub New()
+            If [GLOBAL].CONFIG Is Nothing OrElse [GLOBAL].CONFIG.SystemConnectionString.Trim = "" Then
+                [GLOBAL].CONFIG = New PROCNASA.BusinessLayer.CLS_Config99("Lorvavex")
+                With [GLOBAL].CONFIG
+                    .Read()
+                    .CONN_STRING_SIST = .EstuderConnectionString
+                    .CONN_STRING_PASS = .PassConnectionString
+                    .CONN_STRING_BOOK = .SystemConnectionString
+                    .CLAVE_SISTEMA = "Interfase_eRevMax"
+                End With
+            End If
+
+            If [GLOBAL].gUsuario Is Nothing OrElse [GLOBAL].gUsuario.Login.Trim = "" Then
+                If PROCNASA.Classes.CLS_USUARIO.ExistUsuario_("LORVAVEX", "XXXX") Then
+                    [GLOBAL].gUsuario = PROCNASA.Classes.CLS_USUARIO.GetUsuaurioByLogin_("LORVAVEX")
+                End If
+            End If
+        End Sub
+#End Region
+#Region "Book"
+        Public Function GetTemplateFieldCollection() As CLS_Template_Field_Collection
+            Return BookFields("ResId", "TEXTO", "ServiceInventoryCode", "TEXTO", "Inclusive", "TEXTO", "Quantity", "TEXTO", "ServicePricingType", "TEXTO", "AmountBeforeTax", "TEXTO", "AmountAfterTax", "TEXTO", "CurrencyCode", "TEXTO", "Start", "TEXTO", "Endd", "TEXTO", "Name", "TEXTO", "GuestViewable", "TEXTO", "Text", "TEXTO", "AgeQualifyingCode10", "TEXTO", "AgeQualifyingCode8", "TEXTO")
+        End Function
+
+        Public Function GetBookStructure(AssemblyName As String) As CLS_BookStructure
+            Try
+                Return BookStructureOf(AssemblyName, BookName, TemplateVersion, "Book para el registro de servicios adicionales", GetTemplateFieldCollection())
+            Catch ex As Exception
+                Throw New Exception(String.Format("CLS_EnhancementsTCBAL.GetBookStructure: {0}", ex.Message), ex)
+            End Try
+        End Function
+
+        Public Function GetEnhancements(ResId As String) As List(Of CLS_EnhancementsTCINFO)
+            Try
+                Return m_EntityObjectDAL.GetEnhancements(ResId)
+            Catch ex As Exception
+                Throw BookError("CLS_EnhancementsTCBAL.GetEnhancements", ex)
+            End Try
+        End Function
+#End Region
+    End Class
+End Namespace
