@@ -896,6 +896,9 @@ Namespace BusinessLayer
                             ProcessInventory()
 
                         End If
+                        ProcessRestriction()
+                        ProcessLOS()
+                        ProcessRatePlan()
 
                         MOD_Interfase.ClearMessageTable()
                         ' This is a fixed 10-second pause between passes, and it blocks the thread
