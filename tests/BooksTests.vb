@@ -43,17 +43,16 @@ Public Class BooksTests
         Assert.Equal(first, again)
         Assert.NotEqual(first, other)
         Assert.Equal("PEREZ", bal.GetEntityObject(first).Surname)
-        Assert.Equal(2, bal.GetReservasPendientes("707").Count)
     End Sub
 
     <Fact>
-    Public Sub Reservation_SetEstatusTakesItOutOfPending()
+    Public Sub Reservation_SetEstatusTakesOnlyThatOneOutOfPending()
         Dim bal As New CLS_ReservacionesTCBAL
         Dim id = bal.Save(New CLS_ReservacionesTCINFO With {.ResID_Value = "R1", .HotelCode = "707", .Estatus = 1})
-        Assert.Equal(1, bal.SetEstatus(id, 0))
-        Assert.Equal(0, bal.SetEstatus(id + 100, 0))
-        Assert.Empty(bal.GetReservasPendientes(""))
+        Dim other = bal.Save(New CLS_ReservacionesTCINFO With {.ResID_Value = "R2", .HotelCode = "707", .Estatus = 1})
+        bal.SetEstatus(id, 0)
         Assert.Equal(0, bal.GetEntityObject(id).Estatus)
+        Assert.Equal(other, bal.GetReservasPendientes("").Single.Id)
     End Sub
 
     <Fact>

@@ -428,7 +428,7 @@ Namespace BusinessLayer
         Public Function ResponseInterfase(obj As CLS_InventarioTCINFO, ServiceWindows As Boolean) As String
             ' This sets the protocol for every connection in the process, not only this request.
             System.Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
-            Dim request As System.Net.WebRequest = System.Net.WebRequest.Create("https://connect-htng.ratetiger.com/HTNGConnector/HTNG2013BWs")
+            Dim request As System.Net.WebRequest = System.Net.WebRequest.Create(My.Settings.HTNGEndpoint)
 
             Dim oHotelDAL As New CLS_HotelTCBAL
             Dim oHoteInfo As New CLS_HotelTCInfo
@@ -705,7 +705,7 @@ Namespace BusinessLayer
         ''' </summary>
         Public Async Function ResponseInterfaseBackEnd(obj As CLS_InventarioTCINFO, HotelInfo As CLS_HotelTCInfo, MsgId As Integer, Token As String, ServiceWindows As Boolean) As Task(Of String)
             System.Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
-            Dim request As System.Net.WebRequest = System.Net.WebRequest.Create("https://connect-htng.ratetiger.com/HTNGConnector/HTNG2013BWs")
+            Dim request As System.Net.WebRequest = System.Net.WebRequest.Create(My.Settings.HTNGEndpoint)
 
             Dim MessageID As Integer
 

@@ -562,7 +562,7 @@ Public Class CLS_LOSTCBAL
         ' request.
         System.Net.ServicePointManager.SecurityProtocol = 3072
         'Configuro la petición
-        Dim request As Net.WebRequest = Net.WebRequest.Create("https://connect-htng.ratetiger.com/HTNGConnector/HTNG2013BWs")
+        Dim request As Net.WebRequest = Net.WebRequest.Create(My.Settings.HTNGEndpoint)
 
         'Obtenemos el codigo del hotel y aceso
         Dim Bal As New CLS_HotelTCBAL

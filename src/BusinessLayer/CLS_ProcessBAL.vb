@@ -332,11 +332,6 @@ Namespace BusinessLayer
                 Dim INFOTIPO As List(Of EntityObjects.CLS_ReservacionesTCINFO)
 
                 Dim utilities As New FrontWinForms.Classes.CLS_Utilerias
-                Dim ratePlanInfo As New EntityObjects.CLS_RatePlanTCINFO
-                Dim profileInfoF4 As New EntityObjects.cls_ProfilesF4TCInfo
-                Dim InvTypeCodeInfo As New EntityObjects.CLS_InvTypeCodeTCINFO
-                Dim FlagRoomType As Boolean = True
-                Dim FlagRatePlan As Boolean = True
 
                 Dim paramsRpt As New List(Of Hashtable) From {
                     New Hashtable From {
@@ -354,6 +349,11 @@ Namespace BusinessLayer
                 INFOTIPO = TPV.GetEntityObject(resPendientes)
 
                 For Each item In INFOTIPO
+                    Dim ratePlanInfo As New EntityObjects.CLS_RatePlanTCINFO
+                    Dim profileInfoF4 As New EntityObjects.cls_ProfilesF4TCInfo
+                    Dim InvTypeCodeInfo As New EntityObjects.CLS_InvTypeCodeTCINFO
+                    Dim FlagRoomType As Boolean = True
+                    Dim FlagRatePlan As Boolean = True
 
                     ' These are the same two cancellation checks as in the socket path, with the
                     ' status written through the back end.
@@ -546,6 +546,7 @@ Namespace BusinessLayer
                                 Await updateEstatusBackEnd(IdBookInventario, INVInfo.Id, "Estatus", "1")
                             End If
                         End If
+                        Await saveInventarioBackend(New EntityObjects.CLS_InventarioTCINFO With {.HotelCode = item.HotelCode, .UniqueID = item.UniqueID, .Target = "Production", .Start = item.Start, .Endd = item.Endd, .InvTypeCode = item.RoomTypeCode, .Count4 = 0, .Estatus = 1, .MultiId = 0})
                     End If
 
                 Next
@@ -757,11 +758,10 @@ Namespace BusinessLayer
 
                         MOD_Interfase.SetNewMensaje("9", ServiceWindows)
 
-                        ' The update target is fixed at 72 instead of being looked up in Process
-                        ' like the other ids. Rows without INVTYPECODE still get Estatus 0 here,
-                        ' even though they were not sent.
+                        ' Rows without INVTYPECODE still get Estatus 0 here, even though they were
+                        ' not sent.
                         If FrontMinetra Then
-                            Dim IdReportUpdate = 72
+                            Dim IdReportUpdate = IdBookInventario
                             Dim paramsUpd As New List(Of Hashtable) From {
                                 New Hashtable From {
                                     {"field", "Estatus"},

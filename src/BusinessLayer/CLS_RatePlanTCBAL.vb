@@ -763,7 +763,7 @@ Namespace BusinessLayer
             Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
             ' SecurityProtocol is process-wide: every connection opened after the line above uses
             ' TLS 1.2 only. No data is sent until the request stream is opened further down.
-            Dim request As Net.WebRequest = Net.WebRequest.Create("https://connect-htng.ratetiger.com/HTNGConnector/HTNG2013BWs")
+            Dim request As Net.WebRequest = Net.WebRequest.Create(My.Settings.HTNGEndpoint)
 
             Dim _ObjCLS_Hotel As New CLS_HotelTCBAL
             Dim objCLS_HotelTCInfo As New CLS_HotelTCInfo

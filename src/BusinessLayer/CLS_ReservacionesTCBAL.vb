@@ -1623,7 +1623,7 @@ Public Class CLS_ReservacionesTCBAL
             hotelInfo = hotelBAL.GetEntityObject(hotelInfo)
 
             System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.SystemDefault
-            Dim request As System.Net.WebRequest = System.Net.WebRequest.Create("https://connect-htng.ratetiger.com/HTNGConnector/HTNG2013BWs")
+            Dim request As System.Net.WebRequest = System.Net.WebRequest.Create(My.Settings.HTNGEndpoint)
             'Write string
             Dim xml As String = String.Empty
 
@@ -1720,7 +1720,7 @@ Public Class CLS_ReservacionesTCBAL
             ' SystemDefault lets the operating system choose the TLS version. This setting is
             ' process-wide and affects every later request.
             System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.SystemDefault
-            Dim request As System.Net.WebRequest = System.Net.WebRequest.Create("https://connect-htng.ratetiger.com/HTNGConnector/HTNG2013BWs")
+            Dim request As System.Net.WebRequest = System.Net.WebRequest.Create(My.Settings.HTNGEndpoint)
             'Write string
             Dim xml As String = String.Empty
             'Leer Xml
@@ -1733,7 +1733,7 @@ Public Class CLS_ReservacionesTCBAL
             xml = xml.Replace("@PmsID", obj.IdPMS) '--TravelClick Value Response AA
             xml = xml.Replace("@EchoToken", obj.EchoToken) 'obligatorio en la respuesta se debe mandar exactamente totalmente IGUAL al que mandan
             'Partes dinamicas encabezado
-            xml = xml.Replace("@TimeStamp", String.Format("{0}-{1}-{2}T{3}:{4}:{5}", Now.Year.ToString("0000"), Now.Month.ToString("00"), Now.Day.ToString("00"), Now.Hour.ToString("00"), Now.Minute.ToString("00"), Now.Second.ToString("00") + Now.Millisecond.ToString()))
+            xml = xml.Replace("@TimeStamp", String.Format("{0}-{1}-{2}T{3}:{4}:{5}", Now.Year.ToString("0000"), Now.Month.ToString("00"), Now.Day.ToString("00"), Now.Hour.ToString("00"), Now.Minute.ToString("00"), Now.Second.ToString("00"), Now.Millisecond.ToString()))
             Select Case obj.Estatus
                 Case 1
                     xml = xml.Replace("@ResResponseType", "Committed")

@@ -631,7 +631,7 @@ Public Class CLS_RestrictionTCBAL
         ' This sets TLS 1.2 for every later request in the process, not only this one.
         System.Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
 
-        Dim myRequest As System.Net.WebRequest = System.Net.WebRequest.Create("https://connect-htng.ratetiger.com/HTNGConnector/HTNG2013BWs")
+        Dim myRequest As System.Net.WebRequest = System.Net.WebRequest.Create(My.Settings.HTNGEndpoint)
 
         ' Channel credentials come from the hotel record matching obj.HotelCode, and ObjHT is
         ' replaced by the looked-up record.

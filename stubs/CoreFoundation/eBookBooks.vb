@@ -146,7 +146,6 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
 
     Public Class CLS_TabEstInfo
         Public Enum eStatus
-            Disabled
             Enabled
         End Enum
         Public Id As Integer

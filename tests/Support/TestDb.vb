@@ -1,5 +1,4 @@
 Imports System.IO
-Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
 Imports LORVAVEX.PROCNASA
 
 ''' <summary>A fresh SQLite system database with the module's books registered, set as the global CONFIG.</summary>
@@ -17,11 +16,7 @@ Public Module TestDb
         [GLOBAL].CONFIG = New BusinessLayer.CLS_Config99("Lorvavex", _Last)
         [GLOBAL].CONFIG.Read()
         [GLOBAL].gUsuario = Nothing
-        Dim asm = GetType(LORVAVEX.MINETRA.Satelites.eRevMaxCore.BusinessLayer.CLS_ProcessBAL).Assembly
-        For Each t In asm.GetTypes().Where(Function(x) x.GetConstructor(Type.EmptyTypes) IsNot Nothing)
-            Dim m = t.GetMethod("GetBookStructure", {GetType(String)})
-            If m IsNot Nothing Then CLS_Book.Register(m.Invoke(Activator.CreateInstance(t), {asm.GetName.Name}))
-        Next
+        StandIns.ModuleInstaller.RegisterBooks(GetType(LORVAVEX.MINETRA.Satelites.eRevMaxCore.BusinessLayer.CLS_ProcessBAL).Assembly)
         Return _Last
     End Function
 End Module
