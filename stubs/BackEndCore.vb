@@ -39,7 +39,7 @@ Namespace BackEndCore
         End Function
 
         Public Function GetBooksAsync(Filter As String) As Task(Of List(Of Hashtable))
-            Return Task.FromResult(Where(SqlHelper.Query("SELECT ID AS cve_bloq, DESCRIPTION AS desc_doc, NAME AS nombre, HEADER_TABLE AS tabla FROM EB_BOOKS ORDER BY ID", BookStore.Cs(Cs())), Filter))
+            Return Task.FromResult(Where(SqlHelper.Query("SELECT ID AS cve_bloq, DESCRIPTION AS desc_doc, NAME AS nombre, HEADER_TABLE AS tabla FROM EB_BOOKS ORDER BY ID", Cs()), Filter))
         End Function
 
         ''' <summary>The report's rows, or Nothing when there are none.</summary>
