@@ -60,6 +60,7 @@ Public Class ChannelTests
     Private Function Last() As ChannelMessage
         Dim m = Server.Received.Last
         Assert.Equal("1001", m.HotelCode)
+        Assert.True(m.Accepted)
         Return m
     End Function
 

@@ -92,7 +92,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
         Private Shared Function ColumnType(fieldType As String) As String
             Select Case If(fieldType, "").Trim.ToUpperInvariant
                 Case "NUMERO" : Return "NUMERIC"
-                Case "SINO" : Return "INTEGER"
+                Case "SINO" : Return "BOOLEAN"
                 Case Else : Return "TEXT" ' TEXTO, CLAVE, FECHA (ISO date text)
             End Select
         End Function

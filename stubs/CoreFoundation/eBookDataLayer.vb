@@ -63,19 +63,25 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.DataLayer
             Dim pars = String.Join(", ", fields.Select(Function(f, i) "@p" & i))
             Dim sql = If(fields.Count = 0, $"INSERT INTO [{table}] DEFAULT VALUES", $"INSERT INTO [{table}] ({cols}) VALUES ({pars})")
             Return SqlHelper.Query(sql & $"; UPDATE [{table}] SET NUM_DOC = CVE_ENC WHERE CVE_ENC = last_insert_rowid(); SELECT last_insert_rowid()",
-                                   ConnectionString, fields.Select(Function(f) f.Value).ToArray).Rows(0)(0)
+                                   ConnectionString, Values(table, fields, ConnectionString)).Rows(0)(0)
         End Function
 
         ''' <summary>Updates the header row whose NUM_DOC is Id; returns the rows affected.</summary>
+        ''' <summary>The fields' values; "True"/"False" become 1/0 in yes/no (BOOLEAN) columns, as a bit column takes them.</summary>
+        Private Function Values(table As String, fields As List(Of Common.DataLayer.CLS_FieldValues), cs As String) As Object()
+            Dim bits = SqlHelper.Query("SELECT UPPER(name) FROM pragma_table_info(@p0) WHERE type = 'BOOLEAN'", cs, table).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString).ToList
+            Return fields.Select(Function(f) If(bits.Contains(f.FieldName.ToUpperInvariant) AndAlso TypeOf f.Value Is String AndAlso Boolean.TryParse(f.Value, Nothing), CObj(If(CBool(f.Value), 1, 0)), f.Value)).ToArray
+        End Function
+
         Public Function UpdateinBook(BookName As String, Header As List(Of Common.DataLayer.CLS_FieldValues), Detail As Object, Id As Integer, ConnectionString As String) As Integer
             ConnectionString = Cs(ConnectionString)
             Dim table = GetHeaderTableName(BookName, ConnectionString)
             Dim fields = Header.Where(Function(f) Not f.FieldName.Equals("NUM_DOC", StringComparison.OrdinalIgnoreCase)).ToList
             If fields.Count = 0 Then Return 0
             Dim sets = String.Join(", ", fields.Select(Function(f, i) $"[{f.FieldName}] = @p{i}"))
-            Dim values = fields.Select(Function(f) f.Value).ToList
-            values.Add(Id)
-            Return SqlHelper.Execute($"UPDATE [{table}] SET {sets} WHERE NUM_DOC = @p{fields.Count}", ConnectionString, values.ToArray)
+            Dim args = Values(table, fields, ConnectionString).ToList
+            args.Add(Id)
+            Return SqlHelper.Execute($"UPDATE [{table}] SET {sets} WHERE NUM_DOC = @p{fields.Count}", ConnectionString, args.ToArray)
         End Function
     End Module
 End Namespace
