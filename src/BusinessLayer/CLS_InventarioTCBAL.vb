@@ -582,6 +582,7 @@ Namespace BusinessLayer
                 dataStream = CType(request.GetResponse(), Net.HttpWebResponse).GetResponseStream()
                 Dim reader As New IO.StreamReader(dataStream)
                 Dim responseFromServer As String = reader.ReadToEnd()
+                reader.Close()
                 SetNewMensaje(responseFromServer, ServiceWindows)
                 Return responseFromServer
 
@@ -816,6 +817,7 @@ Namespace BusinessLayer
                 dataStream = CType(request.GetResponse(), Net.HttpWebResponse).GetResponseStream()
                 Dim reader As New IO.StreamReader(dataStream)
                 Dim responseFromServer As String = reader.ReadToEnd()
+                reader.Close()
                 SetNewMensaje(responseFromServer, ServiceWindows)
                 Return responseFromServer
 

@@ -671,6 +671,7 @@ Public Class CLS_LOSTCBAL
         Dim sr As New IO.StreamReader(dataStream)
         ' The whole reply is read into memory before it is stored and returned.
         Dim result As String = sr.ReadToEnd
+        sr.Close()
         'aqui se guarda el XML con rresulmen
         SetNewMensaje(result, ServiceWindows)
         Return result

@@ -906,6 +906,7 @@ Namespace BusinessLayer
                         System.Threading.Thread.Sleep(10000)
                     Loop
                 End If
+            Catch ex As Threading.ThreadAbortException
             Catch ex As Exception
                 LORVAVEX.PROCNASA.BusinessLayer.CLS_EventLog.WriteToEventLog(ex.Message, "Interfase Garberex", EventLogEntryType.Error, "Application")
                 MOD_Interfase.SetNewMensaje("Problemas al procesar Intentando de nuevo en 10 Seg.", ServiceWindows)

@@ -978,6 +978,7 @@ Namespace BusinessLayer
             Dim myDataStream As IO.Stream = CType(myResponse, Net.HttpWebResponse).GetResponseStream()
             Dim myStreamReader As New IO.StreamReader(myDataStream)
             Dim strStatus As String = myStreamReader.ReadToEnd()
+            myStreamReader.Close()
 
             Call SetNewMensaje(strStatus, ServiceWindows)
 

@@ -1795,6 +1795,7 @@ Public Class CLS_ReservacionesTCBAL
             Dim myWebStream As System.IO.Stream = myWebResponse.GetResponseStream()
             Dim MyStreamReader As New System.IO.StreamReader(myWebStream)
             Dim ResponseString As String = MyStreamReader.ReadToEnd()
+            MyStreamReader.Close()
 
             ' The reply is handed on together with the ServiceWindows flag before it is returned.
             Call SetNewMensaje(ResponseString, ServiceWindows)

@@ -785,6 +785,7 @@ Public Class CLS_RestrictionTCBAL
             Dim streamDatos As IO.Stream = response.GetResponseStream()
             Dim reader As New IO.StreamReader(streamDatos)
             Dim StrVuelta As String = reader.ReadToEnd()
+            reader.Close()
             ' The raw response text goes to SetNewMensaje and is also returned.
             SetNewMensaje(StrVuelta, ServiceWindows)
 
