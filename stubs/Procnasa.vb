@@ -81,11 +81,6 @@ Namespace LORVAVEX.PROCNASA.Classes
             Dim dt = DataAccess.SqlHelper.Query("SELECT LOGIN FROM USUARIOS WHERE LOGIN = @p0", Cs(), login)
             Return If(dt.Rows.Count = 0, Nothing, New CLS_USUARIO With {.Login = dt.Rows(0)(0)})
         End Function
-
-        ''' <summary>Adds or replaces a user (for the host's install).</summary>
-        Public Shared Sub SaveUsuario_(login As String, password As String)
-            DataAccess.SqlHelper.Execute("INSERT OR REPLACE INTO USUARIOS (LOGIN, PASSWORD) VALUES (@p0, @p1)", Cs(), login, password)
-        End Sub
     End Class
 End Namespace
 
