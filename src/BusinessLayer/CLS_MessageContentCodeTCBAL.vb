@@ -1,53 +1,13 @@
-Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
-Imports LORVAVEX.PROCNASA
 Namespace BusinessLayer
     ''' <summary>
     ''' Catalog book MessageContentCode (Clave, Descripcion), offered as a help to the fields that take its codes.
     ''' </summary>
     Public Class CLS_MessageContentCodeTCBAL
+        Inherits CLS_CatalogTCBAL
         Public Const BookName As String = "MessageContentCode"
-        Public Const SubSetName As String = "SubSet-" & BookName
-        Public Const TemplateVersion As String = "1.0.0.0"
-#Region "Construtores"
+
         Public Sub New()
-            If [GLOBAL].CONFIG Is Nothing OrElse [GLOBAL].CONFIG.SystemConnectionString.Trim = "" Then
-                [GLOBAL].CONFIG = New PROCNASA.BusinessLayer.CLS_Config99("Lorvavex")
-                With [GLOBAL].CONFIG
-                    .Read()
-                    .CONN_STRING_SIST = .EstuderConnectionString
-                    .CONN_STRING_PASS = .PassConnectionString
-                    .CONN_STRING_BOOK = .SystemConnectionString
-                    .CLAVE_SISTEMA = "Interfase_eRevMax"
-                End With
-            End If
-
-            If [GLOBAL].gUsuario Is Nothing OrElse [GLOBAL].gUsuario.Login.Trim = "" Then
-                If PROCNASA.Classes.CLS_USUARIO.ExistUsuario_("LORVAVEX", "XXXX") Then
-                    [GLOBAL].gUsuario = PROCNASA.Classes.CLS_USUARIO.GetUsuaurioByLogin_("LORVAVEX")
-                End If
-            End If
+            MyBase.New(BookName, "Book para el registro de códigos de contenido de mensaje")
         End Sub
-#End Region
-#Region "Book"
-        Public Function GetTemplateFieldCollection() As CLS_Template_Field_Collection
-            Return BookFields("Clave", "TEXTO", "Descripcion", "TEXTO")
-        End Function
-
-        Public Function GetBookStructure(AssemblyName As String) As CLS_BookStructure
-            Try
-                Return BookStructureOf(AssemblyName, BookName, TemplateVersion, "Book para el registro de códigos de contenido de mensaje", GetTemplateFieldCollection())
-            Catch ex As Exception
-                Throw New Exception(String.Format("CLS_MessageContentCodeTCBAL.GetBookStructure: {0}", ex.Message), ex)
-            End Try
-        End Function
-
-        Public Function GetHelpId() As Integer
-            Try
-                Return BookHelpId(BookName, "Clave", "Descripcion")
-            Catch ex As Exception
-                Throw BookError("CLS_MessageContentCodeTCBAL.GetHelpId", ex)
-            End Try
-        End Function
-#End Region
     End Class
 End Namespace
