@@ -105,9 +105,9 @@ Public Module MOD_Interfase
                 Directory.CreateDirectory(Folder)
             End If
 
-            Dim fs As FileStream = IO.File.Create(String.Format("{0}/{1}.txt", Folder, newFile))
-            fs.Write(FileXml, 0, FileXml.Length)
-            fs.Close()
+            Using fs As FileStream = IO.File.Create(String.Format("{0}/{1}.txt", Folder, newFile))
+                fs.Write(FileXml, 0, FileXml.Length)
+            End Using
 
             Return True
         Catch ex As Exception

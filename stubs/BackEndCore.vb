@@ -21,10 +21,13 @@ Namespace BackEndCore
         Public Property Uri As String
         Public Property Token As String
 
+        ''' <summary>Answers on a pool thread, as the API's HTTP call does.</summary>
         Public Function LoginAsync(IdProject As Integer, User As String, Password As String) As Task(Of Boolean)
-            If String.IsNullOrEmpty(Password) Then Throw New UnauthorizedAccessException(String.Format("Back end: login of {0} to project {1} refused.", User, IdProject))
-            Token = Guid.NewGuid.ToString("N")
-            Return Task.FromResult(True)
+            Return Task.Run(Function()
+                                If String.IsNullOrEmpty(Password) Then Throw New UnauthorizedAccessException(String.Format("Back end: login of {0} to project {1} refused.", User, IdProject))
+                                Token = Guid.NewGuid.ToString("N")
+                                Return True
+                            End Function)
         End Function
 
         Public Function GetReportsAsync(Filter As String) As Task(Of List(Of Hashtable))

@@ -145,9 +145,11 @@ Namespace LORVAVEX.PROCNASA.DataAccess
             sql = Regex.Replace(sql, "dateadd\s*\(\s*dd\s*,\s*datediff\s*\(\s*dd\s*,\s*0\s*,\s*([^()]+?)\s*\)\s*,\s*0\s*\)", "date($1)", IC)
             sql = Regex.Replace(sql, "\bisnull\s*\(", "ifnull(", IC)
             sql = Regex.Replace(sql, "^\s*select\s+top\s+(\d+)\s+(.*?)[\s;]*$", "SELECT $2 LIMIT $1", IC Or RegexOptions.Singleline)
-            ' Statements joined without ";": close each one before the next INSERT/UPDATE/DELETE outside quotes.
+            ' XACT_ABORT: a failing statement throws and closing the connection rolls the open transaction back.
+            sql = Regex.Replace(sql, "^\s*set\s+xact_abort\s+on\s+", "", IC)
+            ' Statements joined without ";": close each one before the next INSERT/UPDATE/DELETE/COMMIT outside quotes.
             Dim masked = Regex.Replace(sql, "'[^']*'|\[[^\]]*\]", Function(m) New String("x"c, m.Length))
-            For Each m In Regex.Matches(masked, "(?<=[^;\s]\s+)\b(insert|update|delete)\b", IC).Cast(Of Match).Reverse()
+            For Each m In Regex.Matches(masked, "(?<=[^;\s]\s+)\b(insert|update|delete|commit)\b", IC).Cast(Of Match).Reverse()
                 sql = sql.Insert(m.Index, ";")
             Next
             Return sql

@@ -26,6 +26,7 @@ Public Class BackEndTests
         CLS_CONFI_BAL.Seed(Front, Path.Combine(dir, "front.txt"))
         Hotel(Util.Codifica_(Front))
         Dim types As New CLS_InvTypeCodeTCDAL
+        types.Insert(New CLS_InvTypeCodeTCINFO With {.HotelCode = "2002", .Clave = "KING", .ClaveFront = "K2", .Total = 3})
         types.Insert(New CLS_InvTypeCodeTCINFO With {.HotelCode = "1001", .Clave = "DBL", .ClaveFront = "DBL", .Total = 10})
         types.Insert(New CLS_InvTypeCodeTCINFO With {.HotelCode = "1001", .Clave = "KING", .ClaveFront = "KNG", .Total = 5})
         Call New CLS_RatePlanTCBAL().Save(New CLS_RatePlanTCINFO With {.HotelCode = "1001", .RatePlanCode = "BAR", .CveAge = "AG1", .CveCia = "CIA1", .Start = Day0, .Endd = Day0.AddDays(30)})
@@ -107,6 +108,25 @@ Public Class BackEndTests
         Assert.Equal({CDbl(r1.numresda), 0}, {res.GetEntityObject(unknownRoom).IdPMS, res.GetEntityObject(unknownRoom).Estatus})
         Assert.Equal({CDbl(r2.numresda), 0}, {res.GetEntityObject(unknownRate).IdPMS, res.GetEntityObject(unknownRate).Estatus})
         Assert.Equal({"UR1 DBL " & D(0) & " " & D(3) & " 1", "UR2 KING " & D(1) & " " & D(2) & " 1"}, Entries.Select(Function(e) $"{e.UniqueID} {e.InvTypeCode} {e.Start} {e.Endd} {e.Estatus}"))
+        Dim row As New Hashtable(StringComparer.OrdinalIgnoreCase) From {{"NUM_DOC", "1"}, {"GuaranteeCode", "GT"}, {"GuaranteeType", "GuaranteeRequired"}}
+        Assert.Equal("GuaranteeRequired", res.GetEntityObject(New List(Of Hashtable) From {row}).Single.GuaranteeType)
+    End Sub
+
+    <Fact>
+    Public Sub FailedReservations_StayPendingForTheNextPass()
+        Dim bal As New CLS_ReservacionesTCBAL
+        Dim id = Reserve("R1", "DBL", "BAR", D(0), D(2))
+        Hotel(Util.Codifica_(Front & ";Read Only=True"))
+        Pass("ProcessReservationBackEnd").Wait()
+        Assert.Equal(1, bal.GetEntityObject(id).Estatus)
+        Hotel(Util.Codifica_(Front))
+        Dim item = bal.GetEntityObject(id)
+        item.Count = ""
+        bal.Save(item)
+        Dim ex = Assert.ThrowsAny(Of Exception)(Sub() Pass("ProcessReservationBackEnd").Wait())
+        Assert.Contains("SetReservaBackEnd", ex.GetBaseException.Message)
+        Assert.Equal(1, bal.GetEntityObject(id).Estatus)
+        Assert.Empty(New CLS_DB_DATOS_BAL With {.ConnectionString = Front}.FindBy(New CLS_DB_DATOS_Info With {.numregstrda = "R1"}))
     End Sub
 
     <Fact>

@@ -9,7 +9,7 @@ Imports StandIns
 <Collection("db")>
 Public Class ChannelTests
     Implements IDisposable
-    Private ReadOnly Server As New ChannelServer({"1001|demo|demo"})
+    Private ReadOnly Server As New ChannelServer({"1001|demo|demo", "1001|demo|año&<1>"})
     Private ReadOnly Day0 As Date = Today.AddDays(10)
     Private ReadOnly Pms As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
 
@@ -151,14 +151,16 @@ Public Class ChannelTests
         Assert.Empty(bal.GetLOSPendiente("1001"))
     End Sub
 
-    Private Function RatePlan(code As String, Optional notif As String = "Overlay") As CLS_RatePlanTCINFO
+    ''' <summary>A plan whose rates are kept under its rate list (by default its own code).</summary>
+    Private Function RatePlan(code As String, Optional notif As String = "Overlay", Optional rateList As String = Nothing) As CLS_RatePlanTCINFO
         Dim rates As New CLS_RateTCBAL, bases As New CLS_RateBaseTCDAL, adic As New CLS_RateAdicTCDAL
-        Dim rateId = rates.Save(New CLS_RateTCINFO With {.RatePlanCode = code, .InvTypeCode = "DBL", .Start = Day0, .Endd = Day0.AddDays(5), .CurrencyCode = "USD", .UnitMultiplier = "1", .RateTimeUnit = "Day",
+        rateList = If(rateList, code)
+        Dim rateId = rates.Save(New CLS_RateTCINFO With {.RatePlanCode = rateList, .InvTypeCode = "DBL", .Start = Day0, .Endd = Day0.AddDays(5), .CurrencyCode = "USD", .UnitMultiplier = "1", .RateTimeUnit = "Day",
             .Mon = "True", .Tue = "True", .Weds = "True", .Thur = "True", .Fri = "True", .Sat = "True", .Sun = "True"})
         bases.Insert(New CLS_RateBaseTCINFO With {.RateId = rateId, .AgeQualifyingCode = "10", .NumberOfGuests = "1", .AmountBeforeTax = "100"})
         bases.Insert(New CLS_RateBaseTCINFO With {.RateId = rateId, .AgeQualifyingCode = "10", .NumberOfGuests = "2", .AmountBeforeTax = "120"})
         adic.Insert(New CLS_RateAdicTCINFO With {.RateId = rateId, .AgeQualifyingCode = "8", .Amount = "15"})
-        Dim plan As New CLS_RatePlanTCINFO With {.HotelCode = "1001", .RatePlanCode = code, .RateList = code, .RatePlanNotifType = notif, .RatePlanCategory = "BAR", .RatePlanStatusType = "Active",
+        Dim plan As New CLS_RatePlanTCINFO With {.HotelCode = "1001", .RatePlanCode = code, .RateList = rateList, .RatePlanNotifType = notif, .RatePlanCategory = "BAR", .RatePlanStatusType = "Active",
             .Start = Day0, .Endd = Day0.AddDays(30), .CurrencyCode = "USD", .IsCommissionable = "True", .IsPercent = "True", .Amount = "10", .RestrictedDisplayIndicator = "False",
             .DescriptionSText = "Best rate", .DescriptionLText = "Best available rate", .MessageContentCode = "8", .Estatus = 0}
         plan.Id = New CLS_RatePlanTCBAL().Save(plan)
@@ -168,14 +170,14 @@ Public Class ChannelTests
     <Fact>
     Public Sub RatePlan_CheckedQueuedAndSentWithRatesBasesAndAdditionalAmounts()
         Dim bal As New CLS_RatePlanTCBAL
-        Dim plan = RatePlan("BAR")
+        Dim plan = RatePlan("WEB", rateList:="BAR")
         bal.SendRatePlan(plan.Id.ToString)
         plan = bal.GetRatePlanPendiente("1001").Single
         Assert.Equal(1, plan.Estatus)
         bal.ResponseInterfase(plan, False)
         Dim msg = Last()
         Assert.Equal("OTA_HotelRatePlanNotifRQ", msg.Name)
-        Assert.Equal("Overlay,BAR,1", Attrs(Nodes(msg, "RatePlan").Single, "RatePlanNotifType", "RatePlanCode", "IsCommissionable"))
+        Assert.Equal("Overlay,WEB,1", Attrs(Nodes(msg, "RatePlan").Single, "RatePlanNotifType", "RatePlanCode", "IsCommissionable"))
         Assert.Equal("10", Nodes(msg, "Commission").Single.GetAttribute("Percent"))
         Assert.Equal($"DBL,{D(0)},{D(5)},USD,1", Attrs(Nodes(msg, "Rate").Single, "InvTypeCode", "Start", "End", "CurrencyCode", "Mon"))
         Assert.Equal({"1:100", "2:120"}, Nodes(msg, "BaseByGuestAmt").Select(Function(e) Attrs(e, "NumberOfGuests", "AmountBeforeTax").Replace(",", ":")))
@@ -196,6 +198,48 @@ Public Class ChannelTests
         bal.ResponseInterfase(plan, False)
         Assert.Equal("Overlay", Nodes(Server.Received.Last, "RatePlan").Single.GetAttribute("RatePlanNotifType"))
         Assert.Equal(0, bal.GetEntityObject(plan.Id).Estatus)
+    End Sub
+
+    Private Function LosRecord() As CLS_LOSTCINFO
+        Return New CLS_LOSTCINFO With {.HotelCode = "1001", .MessageContentCode = "6", .Start = Day0, .Endd = Day0, .Mon = "True", .Tue = "True", .Weds = "True", .Thur = "True",
+            .Fri = "True", .Sat = "True", .Sun = "True", .ArrivalDateBased = "False", .MinMaxMessageType = "SetMinLOS", .Time = "2", .Estatus = 1}
+    End Function
+
+    <Fact>
+    Public Sub MarkupAndAccentsInTheValues_ArriveAsWrittenInEveryMessage()
+        SaveHotel("año&<1>")
+        Restriction()
+        Inventory(4, "5", 1)
+        Dim los As New CLS_LOSTCBAL
+        los.Save(LosRecord())
+        los.ResponseInterfase(los.GetLOSPendiente("1001").Single, False)
+        Last()
+        Dim plan = RatePlan("BAR")
+        plan.DescriptionSText = "Tarifa única & <desayuno>"
+        Call New CLS_RatePlanTCBAL().ResponseInterfase(plan, False)
+        Assert.Equal("Tarifa única & <desayuno>", Nodes(Last(), "Text").First.InnerText)
+        Dim hotel = New CLS_HotelTCBAL().GetEntityObject(New CLS_HotelTCInfo With {.HotelCode = "1001"})
+        Call New CLS_ReservacionesTCBAL().ResponseInterfaseBackEnd(True, True, hotel, Reservation(), False)
+        Assert.Equal("año&<1>", Nodes(Last(), "Password").Single.InnerText)
+        Assert.Equal(5, Server.Received.Where(Function(m) m.Accepted).Count)
+    End Sub
+
+    <Fact>
+    Public Sub ChannelDown_RestrictionLOSRatePlanAndInventoryStayPending()
+        Server.Stop()
+        Dim rest As New CLS_RestrictionTCBAL, los As New CLS_LOSTCBAL, plans As New CLS_RatePlanTCBAL, inv As New CLS_InventarioTCBAL
+        rest.Save(New CLS_RestrictionTCINFO With {.HotelCode = "1001", .MessageContentCode = "6", .Start = Day0, .Endd = Day0, .Mon = "True", .Tue = "True", .Weds = "True", .Thur = "True",
+            .Fri = "True", .Sat = "True", .Sun = "True", .Restriction = "Master", .Status = "Close", .Estatus = 1})
+        los.Save(LosRecord())
+        Dim plan = RatePlan("BAR")
+        plan.Estatus = 1
+        plans.Save(plan)
+        inv.Save(New CLS_InventarioTCINFO With {.HotelCode = "1001", .UniqueID = "U1", .InvTypeCode = "DBL", .Start = D(0), .Endd = D(0), .Count4 = "5", .Estatus = 4})
+        Assert.ThrowsAny(Of Exception)(Function() rest.ResponseInterfase(rest.GetRestrictionPendiente("1001").Single, False))
+        Assert.ThrowsAny(Of Exception)(Function() los.ResponseInterfase(los.GetLOSPendiente("1001").Single, False))
+        Assert.ThrowsAny(Of Exception)(Function() plans.ResponseInterfase(plans.GetRatePlanPendiente("1001").Single, False))
+        Assert.Equal("", inv.ResponseInterfase(inv.GetInventarioPendiente("1001").Single, False))
+        Assert.Equal({1, 1, 1, 1}, {rest.GetRestrictionPendiente("1001").Count, los.GetLOSPendiente("1001").Count, plans.GetRatePlanPendiente("1001").Count, inv.GetInventarioPendiente("1001").Count})
     End Sub
 
     Private Shared Function Reservation() As CLS_ReservacionesTCINFO

@@ -16,6 +16,20 @@ Public Class ModuleTests
     End Sub
 
     <Fact>
+    Public Sub ServiceUser_IsTheConfiguredLogin()
+        Dim settings = Global.LORVAVEX.MINETRA.Satelites.eRevMaxCore.My.MySettings.Default
+        Dim cs = LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString
+        SqlHelper.ExecuteNonQuery("INSERT INTO USUARIOS (LOGIN, PASSWORD) VALUES ('SERVICIO', 'clave')", cs)
+        settings.ServiceLogin = "SERVICIO" : settings.ServicePassword = "clave"
+        Try
+            Dim bal As New CLS_RatePlanTCBAL
+            Assert.Equal("SERVICIO", LORVAVEX.PROCNASA.[GLOBAL].gUsuario.Login)
+        Finally
+            settings.Reload()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub EncryptString_DecryptGivesTheTextBack()
         Dim bal As New CLS_ReservacionesTCBAL
         Dim secret = bal.EncryptString("clave", "Reserva 123", 1)

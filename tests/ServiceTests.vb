@@ -102,6 +102,11 @@ Public Class ServiceTests
         Service.stopProcess()
         Dim loopThread = CType(GetType(CLS_ProcessBAL).GetField("m_Thread", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Service), Thread)
         Assert.True(loopThread.Join(15000))
+        ' The loop went on after login on a pool thread; after the stop it sends nothing more.
+        Call New CLS_InventarioTCBAL().Save(New CLS_InventarioTCINFO With {.HotelCode = "1001", .UniqueID = "INV-2", .Target = "Production", .Start = Day0.ToString("yyyy-MM-dd"),
+            .Endd = Day0.ToString("yyyy-MM-dd"), .InvTypeCode = "DBL", .Count4 = "0", .Estatus = 1, .MultiId = 0})
+        Thread.Sleep(13000)
+        Assert.Equal(1, Pending())
     End Sub
 
     <Fact>

@@ -54,8 +54,8 @@ Namespace BusinessLayer
             ' A global user is set only when none is logged in and the login exists. Otherwise
             ' gUsuario stays as it was.
             If PROCNASA.GLOBAL.gUsuario Is Nothing OrElse PROCNASA.GLOBAL.gUsuario.Login.Trim() = "" Then
-                If PROCNASA.Classes.CLS_USUARIO.ExistUsuario_("LORVAVEX", "XXXX") Then
-                    PROCNASA.GLOBAL.gUsuario = PROCNASA.Classes.CLS_USUARIO.GetUsuaurioByLogin_("LORVAVEX")
+                If PROCNASA.Classes.CLS_USUARIO.ExistUsuario_(My.Settings.ServiceLogin, My.Settings.ServicePassword) Then
+                    PROCNASA.GLOBAL.gUsuario = PROCNASA.Classes.CLS_USUARIO.GetUsuaurioByLogin_(My.Settings.ServiceLogin)
                 End If
             End If
 
@@ -77,8 +77,8 @@ Namespace BusinessLayer
             End If
 
             If PROCNASA.GLOBAL.gUsuario Is Nothing OrElse PROCNASA.GLOBAL.gUsuario.Login.Trim() = "" Then
-                If PROCNASA.Classes.CLS_USUARIO.ExistUsuario_("LORVAVEX", "XXXX") Then
-                    PROCNASA.GLOBAL.gUsuario = PROCNASA.Classes.CLS_USUARIO.GetUsuaurioByLogin_("LORVAVEX")
+                If PROCNASA.Classes.CLS_USUARIO.ExistUsuario_(My.Settings.ServiceLogin, My.Settings.ServicePassword) Then
+                    PROCNASA.GLOBAL.gUsuario = PROCNASA.Classes.CLS_USUARIO.GetUsuaurioByLogin_(My.Settings.ServiceLogin)
                 End If
             End If
 
@@ -450,14 +450,17 @@ Namespace BusinessLayer
                 Cadena = String.Empty
                 Cadena = My.Resources.Pmsconnect_HTNG2011B_Inventory
                 Cadena = Cadena.Replace("@MessageID", MessageID)
-                Cadena = Cadena.Replace("@Username", oHoteInfo.UserName)
-                Cadena = Cadena.Replace("@Password", oHoteInfo.Password)
-                Cadena = Cadena.Replace("@HotelCode", obj.HotelCode)
+                ' Text from the records is escaped, so markup characters such as & or < stay data.
+                Cadena = Cadena.Replace("@Username", Security.SecurityElement.Escape(oHoteInfo.UserName))
+                Cadena = Cadena.Replace("@Password", Security.SecurityElement.Escape(oHoteInfo.Password))
+                Cadena = Cadena.Replace("@HotelCode", Security.SecurityElement.Escape(obj.HotelCode))
                 Cadena = Cadena.Replace("@EchoToken", MessageID)
-                ' This is local time with no zone offset, in the form yyyy-MM-ddTHH:mm:ss.
+                ' This is local time with no zone offset, in the form yyyy-MM-ddTHH:mm:ss, from one
+                ' reading of the clock.
+                Dim Stamp As Date = Now
                 Cadena = Cadena.Replace("@TimeStamp",
-                                           $"{Now.Year.ToString("0000")}-{Now.Month.ToString("00")}-{Now.Day.ToString("00")}" &
-                                           $"T{Now.Hour.ToString("00")}:{Now.Minute.ToString("00")}:{Now.Second.ToString("00")}")
+                                           $"{Stamp.Year.ToString("0000")}-{Stamp.Month.ToString("00")}-{Stamp.Day.ToString("00")}" &
+                                           $"T{Stamp.Hour.ToString("00")}:{Stamp.Minute.ToString("00")}:{Stamp.Second.ToString("00")}")
                 Cadena = Cadena.Replace("@Target", "Production")
                 Cadena = Cadena.Replace("@Version", "1.001")
 
@@ -493,7 +496,7 @@ Namespace BusinessLayer
                         ' Start and End are both the row's date, so each day becomes its own
                         ' inventory element.
                         CadenaDet = CadenaDet.Replace("@End", oOcupInfo.Fecha.ToString("yyyy-MM-dd"))
-                        CadenaDet = CadenaDet.Replace("@InvTypeCod", obj.InvTypeCode.Trim)
+                        CadenaDet = CadenaDet.Replace("@InvTypeCod", Security.SecurityElement.Escape(obj.InvTypeCode.Trim))
 
                         Dim CantiHabVta As Integer = 0
 
@@ -547,21 +550,10 @@ Namespace BusinessLayer
                     Return ""
                 End If
 
-                ' The request is saved with Estatus 0 before the message is posted, so the saved
-                ' state does not depend on whether the post or the reply succeeds. Calls flagged
-                ' FrontMinetra leave the record untouched.
-                If Not Me.FrontMinetra Then
-                    obj.Estatus = 0
-                    Me.Save(obj)
-                End If
-
-
                 Cadena = Cadena.Replace("@Inventory", Inventory)
 
-                ' Encoding.ASCII turns any non-ASCII character, for example in a password or code,
-                ' into "?". ContentLength must be the byte count, and with ASCII that equals the
-                ' character count.
-                Dim byteArray As Byte() = System.Text.Encoding.ASCII.GetBytes(Cadena)
+                ' The body is UTF-8, as its header says. ContentLength must be the byte count.
+                Dim byteArray As Byte() = System.Text.Encoding.UTF8.GetBytes(Cadena)
                 SaveXML("inv", byteArray)
 
                 request.Method = "POST"
@@ -572,19 +564,25 @@ Namespace BusinessLayer
                 request.Timeout = 15000
                 request.Headers.Add("SOAPAction", "URI-of-action")
 
-                Dim dataStream As IO.Stream
-                dataStream = request.GetRequestStream()
-                dataStream.Write(byteArray, 0, byteArray.Length)
-                dataStream.Close()
+                Using dataStream As IO.Stream = request.GetRequestStream()
+                    dataStream.Write(byteArray, 0, byteArray.Length)
+                End Using
 
                 ' GetResponse throws for a non-success HTTP status, and the catch then returns "".
                 ' Callers get "" both when there was nothing to send and when the send failed.
-                dataStream = CType(request.GetResponse(), Net.HttpWebResponse).GetResponseStream()
-                Dim reader As New IO.StreamReader(dataStream)
-                Dim responseFromServer As String = reader.ReadToEnd()
-                reader.Close()
-                SetNewMensaje(responseFromServer, ServiceWindows)
-                Return responseFromServer
+                Using response As Net.HttpWebResponse = CType(request.GetResponse(), Net.HttpWebResponse)
+                    Dim reader As New IO.StreamReader(response.GetResponseStream())
+                    Dim responseFromServer As String = reader.ReadToEnd()
+                    reader.Close()
+                    ' The request is saved with Estatus 0 once the channel has answered, so a failed
+                    ' post leaves it pending. Calls flagged FrontMinetra leave the record untouched.
+                    If Not Me.FrontMinetra Then
+                        obj.Estatus = 0
+                        Me.Save(obj)
+                    End If
+                    SetNewMensaje(responseFromServer, ServiceWindows)
+                    Return responseFromServer
+                End Using
 
             Catch ex As Exception
                 ' Every failure, including lookup, id creation and network errors, ends here. It
@@ -716,13 +714,14 @@ Namespace BusinessLayer
                 Dim Cadena As String = String.Empty
                 Cadena = My.Resources.Pmsconnect_HTNG2011B_Inventory
                 Cadena = Cadena.Replace("@MessageID", MessageID)
-                Cadena = Cadena.Replace("@Username", HotelInfo.UserName)
-                Cadena = Cadena.Replace("@Password", HotelInfo.Password)
-                Cadena = Cadena.Replace("@HotelCode", obj.HotelCode)
+                Cadena = Cadena.Replace("@Username", Security.SecurityElement.Escape(HotelInfo.UserName))
+                Cadena = Cadena.Replace("@Password", Security.SecurityElement.Escape(HotelInfo.Password))
+                Cadena = Cadena.Replace("@HotelCode", Security.SecurityElement.Escape(obj.HotelCode))
                 Cadena = Cadena.Replace("@EchoToken", MessageID)
+                Dim Stamp As Date = Now
                 Cadena = Cadena.Replace("@TimeStamp",
-                                           $"{Now.Year.ToString("0000")}-{Now.Month.ToString("00")}-{Now.Day.ToString("00")}" &
-                                           $"T{Now.Hour.ToString("00")}:{Now.Minute.ToString("00")}:{Now.Second.ToString("00")}")
+                                           $"{Stamp.Year.ToString("0000")}-{Stamp.Month.ToString("00")}-{Stamp.Day.ToString("00")}" &
+                                           $"T{Stamp.Hour.ToString("00")}:{Stamp.Minute.ToString("00")}:{Stamp.Second.ToString("00")}")
                 Cadena = Cadena.Replace("@Target", "Production")
                 Cadena = Cadena.Replace("@Version", "1.001")
 
@@ -752,7 +751,7 @@ Namespace BusinessLayer
                         CadenaDet = CadenaDet.Replace("@UniqueID", MessageID)
                         CadenaDet = CadenaDet.Replace("@Start", oOcupInfo.Fecha.ToString("yyyy-MM-dd"))
                         CadenaDet = CadenaDet.Replace("@End", oOcupInfo.Fecha.ToString("yyyy-MM-dd"))
-                        CadenaDet = CadenaDet.Replace("@InvTypeCod", obj.InvTypeCode.Trim)
+                        CadenaDet = CadenaDet.Replace("@InvTypeCod", Security.SecurityElement.Escape(obj.InvTypeCode.Trim))
 
                         'Obtenemos la cantidad de habitaciones a enviar
                         Dim CantiHabVta As Integer = 0
@@ -800,7 +799,7 @@ Namespace BusinessLayer
 
                 Cadena = Cadena.Replace("@Inventory", Inventory)
 
-                Dim byteArray As Byte() = System.Text.Encoding.ASCII.GetBytes(Cadena)
+                Dim byteArray As Byte() = System.Text.Encoding.UTF8.GetBytes(Cadena)
                 SaveXML("inv", byteArray)
 
                 request.Method = "POST"
@@ -809,17 +808,17 @@ Namespace BusinessLayer
                 request.Timeout = 15000
                 request.Headers.Add("SOAPAction", "URI-of-action")
 
-                Dim dataStream As IO.Stream
-                dataStream = request.GetRequestStream()
-                dataStream.Write(byteArray, 0, byteArray.Length)
-                dataStream.Close()
+                Using dataStream As IO.Stream = request.GetRequestStream()
+                    dataStream.Write(byteArray, 0, byteArray.Length)
+                End Using
 
-                dataStream = CType(request.GetResponse(), Net.HttpWebResponse).GetResponseStream()
-                Dim reader As New IO.StreamReader(dataStream)
-                Dim responseFromServer As String = reader.ReadToEnd()
-                reader.Close()
-                SetNewMensaje(responseFromServer, ServiceWindows)
-                Return responseFromServer
+                Using response As Net.HttpWebResponse = CType(request.GetResponse(), Net.HttpWebResponse)
+                    Dim reader As New IO.StreamReader(response.GetResponseStream())
+                    Dim responseFromServer As String = reader.ReadToEnd()
+                    reader.Close()
+                    SetNewMensaje(responseFromServer, ServiceWindows)
+                    Return responseFromServer
+                End Using
 
             Catch ex As Exception
                 SetNewMensaje("No se Proceso inventario", ServiceWindows)

@@ -28,8 +28,8 @@ Public Class CLS_LOSTCBAL
         ' The global user is filled only when it is missing or has an empty login. If the lookup
         ' user does not exist, gUsuario stays unchanged and may remain Nothing.
         If [GLOBAL].gUsuario Is Nothing OrElse [GLOBAL].gUsuario.Login.Trim = "" Then
-            If PROCNASA.Classes.CLS_USUARIO.ExistUsuario_("LORVAVEX", "XXXX") Then
-                [GLOBAL].gUsuario = PROCNASA.Classes.CLS_USUARIO.GetUsuaurioByLogin_("LORVAVEX")
+            If PROCNASA.Classes.CLS_USUARIO.ExistUsuario_(My.Settings.ServiceLogin, My.Settings.ServicePassword) Then
+                [GLOBAL].gUsuario = PROCNASA.Classes.CLS_USUARIO.GetUsuaurioByLogin_(My.Settings.ServiceLogin)
             End If
         End If
     End Sub
@@ -51,8 +51,8 @@ Public Class CLS_LOSTCBAL
         End If
 
         If [GLOBAL].gUsuario Is Nothing OrElse [GLOBAL].gUsuario.Login.Trim = "" Then
-            If PROCNASA.Classes.CLS_USUARIO.ExistUsuario_("LORVAVEX", "XXXX") Then
-                [GLOBAL].gUsuario = PROCNASA.Classes.CLS_USUARIO.GetUsuaurioByLogin_("LORVAVEX")
+            If PROCNASA.Classes.CLS_USUARIO.ExistUsuario_(My.Settings.ServiceLogin, My.Settings.ServicePassword) Then
+                [GLOBAL].gUsuario = PROCNASA.Classes.CLS_USUARIO.GetUsuaurioByLogin_(My.Settings.ServiceLogin)
             End If
         End If
     End Sub
@@ -584,16 +584,18 @@ Public Class CLS_LOSTCBAL
         ' has to appear in it exactly as spelled, or that value is silently never sent.
         request_content = My.Resources.LOS
         request_content = request_content.Replace("@MessageID", IdMessage)
-        request_content = request_content.Replace("@Username", ObjHotel.UserName)
-        request_content = request_content.Replace("@Password", ObjHotel.Password)
-        request_content = request_content.Replace("@HotelCode", obj.HotelCode)
+        ' Text from the records is escaped, so markup characters such as & or < stay data.
+        request_content = request_content.Replace("@Username", Security.SecurityElement.Escape(ObjHotel.UserName))
+        request_content = request_content.Replace("@Password", Security.SecurityElement.Escape(ObjHotel.Password))
+        request_content = request_content.Replace("@HotelCode", Security.SecurityElement.Escape(obj.HotelCode))
         request_content = request_content.Replace("@EchoToken", IdMessage)
         ' The timestamp uses local time, with each part zero-padded. For example, month 3 becomes
-        ' "03", giving the shape yyyy-MM-ddTHH:mm:ss. Now is read separately for each part.
-        request_content = request_content.Replace("@TimeStamp", String.Format("{0}-{1}-{2}T{3}:{4}:{5}", Now.Year.ToString("0000"), Now.Month.ToString("00"), Now.Day.ToString("00"), Now.Hour.ToString("00"), Now.Minute.ToString("00"), Now.Second.ToString("00"), Now.Millisecond.ToString))
+        ' "03", giving the shape yyyy-MM-ddTHH:mm:ss. Every part comes from one reading of Now.
+        Dim Stamp As Date = Now
+        request_content = request_content.Replace("@TimeStamp", String.Format("{0}-{1}-{2}T{3}:{4}:{5}", Stamp.Year.ToString("0000"), Stamp.Month.ToString("00"), Stamp.Day.ToString("00"), Stamp.Hour.ToString("00"), Stamp.Minute.ToString("00"), Stamp.Second.ToString("00"), Stamp.Millisecond.ToString))
         request_content = request_content.Replace("@Version", "1.001")
         request_content = request_content.Replace("@TransactionIdentifier", "")
-        request_content = request_content.Replace("@MessageContentCode", obj.MessageContentCode)
+        request_content = request_content.Replace("@MessageContentCode", Security.SecurityElement.Escape(obj.MessageContentCode))
         request_content = request_content.Replace("@UniqueID", IdMessage)
         request_content = request_content.Replace("@Start", obj.Start.ToString("yyyy-MM-dd"))
         request_content = request_content.Replace("@End", obj.Endd.ToString("yyyy-MM-dd"))
@@ -604,13 +606,13 @@ Public Class CLS_LOSTCBAL
         ' Matching is exact string comparison, so " 3" or "03" fall into the empty case.
         Select Case obj.MessageContentCode
             Case "2"
-                RatePlanCode = $"RatePlanCode=""{obj.RatePlanCode}"""
+                RatePlanCode = $"RatePlanCode=""{Security.SecurityElement.Escape(obj.RatePlanCode)}"""
             Case "6"
                 RatePlanCode = ""
             Case "1"
-                RatePlanCode = $"InvTypeCode=""{obj.InvTypeCode}"""
+                RatePlanCode = $"InvTypeCode=""{Security.SecurityElement.Escape(obj.InvTypeCode)}"""
             Case "3"
-                RatePlanCode = $"RatePlanCode=""{obj.RatePlanCode}"" InvTypeCode=""{obj.InvTypeCode}"""
+                RatePlanCode = $"RatePlanCode=""{Security.SecurityElement.Escape(obj.RatePlanCode)}"" InvTypeCode=""{Security.SecurityElement.Escape(obj.InvTypeCode)}"""
         End Select
         request_content = request_content.Replace("@RatePlanCode", RatePlanCode)
         ' Each day flag is written as "1" or "0". The template is expected to carry "@Mon" through
@@ -625,22 +627,16 @@ Public Class CLS_LOSTCBAL
         ' Either the whole attribute text is inserted, or an empty string, which leaves the
         ' attribute out of the element entirely.
         request_content = request_content.Replace("@ArrivalDateBased", IIf(obj.ArrivalDateBased, "ArrivalDateBased=""true""", ""))
-        request_content = request_content.Replace("@MinMaxMessageType", obj.MinMaxMessageType)
+        request_content = request_content.Replace("@MinMaxMessageType", Security.SecurityElement.Escape(obj.MinMaxMessageType))
         ' This must run after the "@TimeStamp" replacement. Replace works on raw substrings, so
         ' doing "@Time" first would also rewrite the start of "@TimeStamp" and leave "Stamp"
         ' behind in the message.
-        request_content = request_content.Replace("@Time", obj.Time)
+        request_content = request_content.Replace("@Time", Security.SecurityElement.Escape(obj.Time))
         ' The unit is always "Day", whatever is stored in the record's TimeUnit field.
         request_content = request_content.Replace("@TUnit", "Day")
 
-        ' The status is reset to 0 and persisted before anything is sent. If the post or the reply
-        ' fails later, the record is still left with Estatus 0. If obj.Id is 0, Save inserts a new
-        ' row instead of updating one.
-        obj.Estatus = 0
-        Save(obj)
-
         'Codificamos para ser enviado
-        Dim byteArray() As Byte = Text.Encoding.ASCII.GetBytes(request_content)
+        Dim byteArray() As Byte = Text.Encoding.UTF8.GetBytes(request_content)
 
         ' The encoded request is saved before the connection is opened, so a copy exists even when
         ' sending fails.
@@ -659,22 +655,27 @@ Public Class CLS_LOSTCBAL
 
         'Agregamos la solicitud
 
-        Dim dataStream As IO.Stream = request.GetRequestStream()
-        dataStream.Write(byteArray, 0, byteArray.Length)
-        dataStream.Close()
+        Using dataStream As IO.Stream = request.GetRequestStream()
+            dataStream.Write(byteArray, 0, byteArray.Length)
+        End Using
 
         'Obtenemos la respuesta
-        Dim myResponse As Net.HttpWebResponse = request.GetResponse()
+        Using myResponse As Net.HttpWebResponse = request.GetResponse()
 
-        'Leemos el resultado
-        dataStream = myResponse.GetResponseStream()
-        Dim sr As New IO.StreamReader(dataStream)
-        ' The whole reply is read into memory before it is stored and returned.
-        Dim result As String = sr.ReadToEnd
-        sr.Close()
-        'aqui se guarda el XML con rresulmen
-        SetNewMensaje(result, ServiceWindows)
-        Return result
+            'Leemos el resultado
+            Dim sr As New IO.StreamReader(myResponse.GetResponseStream())
+            ' The whole reply is read into memory before it is stored and returned.
+            Dim result As String = sr.ReadToEnd
+            sr.Close()
+            ' The status is reset to 0 and persisted only once the channel has answered, so a post
+            ' that fails leaves the record pending. If obj.Id is 0, Save inserts a new row instead
+            ' of updating one.
+            obj.Estatus = 0
+            Save(obj)
+            'aqui se guarda el XML con rresulmen
+            SetNewMensaje(result, ServiceWindows)
+            Return result
+        End Using
     End Function
     ''' <summary>
     ''' An Id of 0 means a new record: the data layer's return value becomes the result. Any other

@@ -28,6 +28,8 @@ Namespace BusinessLayer
         Public Property idBookRatePlan As Integer
 
         Private m_Thread As System.Threading.Thread
+        ' Cancelled by stopProcess; each run of the loop checks the source it started with.
+        Private m_Cancel As New System.Threading.CancellationTokenSource
         Private BackEnd As BackEndCore.CLS_BackEndMinetra
         Private HotelInfo As EntityObjects.CLS_HotelTCInfo
 
@@ -224,10 +226,13 @@ Namespace BusinessLayer
         End Sub
 
         Public Sub stopProcess()
+            ' Once Process has resumed after an Await on another thread, the loop is no longer
+            ' running on m_Thread, so it also ends at its next check of the cancelled token. A
+            ' later start gets a new token.
+            m_Cancel.Cancel()
+            m_Cancel = New System.Threading.CancellationTokenSource
             If m_Thread IsNot Nothing Then
                 Try
-                    ' Abort reaches only m_Thread. Once Process has resumed after an Await on
-                    ' another thread, the loop is no longer running on m_Thread.
                     m_Thread.Abort()
                 Catch ex As Threading.ThreadAbortException
 
@@ -423,10 +428,10 @@ Namespace BusinessLayer
                     End If
 
                     '***************** Validate InvType for get Code Front
-                    Dim dataRow = Await BackEnd.GetBookRowsAsync(IdBookInvType, $"Clave = '{Replace(item.RoomTypeCode, "'", "''")}'", "")
+                    Dim dataRow = Await BackEnd.GetBookRowsAsync(IdBookInvType, $"HotelCode = {item.HotelCode} and Clave = '{Replace(item.RoomTypeCode, "'", "''")}'", "")
 
-                    ' This lookup filters on Clave only, so the first row with that code is taken
-                    ' whichever hotel it belongs to. A missing column gives 0 instead of text.
+                    ' This lookup filters on the hotel and Clave, and the first matching row is
+                    ' taken. A missing column gives 0 instead of text.
                     If dataRow.count > 0 Then
                         InvTypeCodeInfo.ClaveFront = If(dataRow(0)("ClaveFront") Is Nothing, 0, dataRow(0)("ClaveFront").ToString())
                         InvTypeCodeInfo.Clave = If(dataRow(0)("Clave") Is Nothing, 0, dataRow(0)("Clave").ToString())
@@ -483,10 +488,12 @@ Namespace BusinessLayer
                                 NumVersion = 2
                             End If
                         End If
-                        ' An error from the save is swallowed and Resultado stays empty, so the
-                        ' item is then handled as a failure.
                         Resultado = BO.Guardar_Reserva(ResInfo, ResInfo, NumVersion, Nothing, False)
                     Catch ex As Exception
+                        ' A failed save is reported and the item keeps its status, so the next
+                        ' pass sends it again.
+                        MOD_Interfase.SetNewMensaje("CLS_ProcessBAL.ProcessReservationBackEnd: " & ex.Message, ServiceWindows)
+                        Continue For
                     Finally
                         LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString = constr
                     End Try
@@ -794,6 +801,7 @@ Namespace BusinessLayer
         ''' complete at once, and the loop then continues on whichever thread resumes it.
         ''' </summary>
         Public Async Sub Process() Implements IProcessInterfase.Process
+            Dim Cancel As System.Threading.CancellationToken = m_Cancel.Token
             Try
                 Dim HotelInfoBAL As New CLS_HotelTCBAL
                 HotelInfo = New EntityObjects.CLS_HotelTCInfo
@@ -884,7 +892,7 @@ Namespace BusinessLayer
                     IdBookInventario = rep_InventariosBook(0)("cve_bloq").ToString()
                     idBookRatePlan = rep_RatePlan(0)("cve_bloq").ToString()
 
-                    Do While True
+                    Do While Not Cancel.IsCancellationRequested
 
                         ' Back-end mode sends inventory before reservations, while socket mode
                         ' sends reservations first.
@@ -902,7 +910,7 @@ Namespace BusinessLayer
 
                         MOD_Interfase.ClearMessageTable()
                         ' This is a fixed 10-second pause between passes, and it blocks the thread
-                        ' that is running the loop.
+                        ' that is running the loop. A stop during the pause ends the loop after it.
                         System.Threading.Thread.Sleep(10000)
                     Loop
                 End If
@@ -912,9 +920,10 @@ Namespace BusinessLayer
                 MOD_Interfase.SetNewMensaje("Problemas al procesar Intentando de nuevo en 10 Seg.", ServiceWindows)
                 LORVAVEX.PROCNASA.BusinessLayer.CLS_EventLog.AppendToLogFile(ex.Message)
                 System.Threading.Thread.Sleep(10000)
-                ' The retry starts again from configuration and login. Each failure nests another
-                ' call to Process, and errors rethrown by the processing methods all arrive here.
-                Process()
+                ' The retry starts again from configuration and login, unless the process was
+                ' stopped. It runs as a new task, so failures do not nest calls on one stack, and
+                ' errors rethrown by the processing methods all arrive here.
+                If Not Cancel.IsCancellationRequested Then Task.Run(AddressOf Process)
             End Try
 
         End Sub

@@ -55,8 +55,8 @@ Namespace BusinessLayer
 
             ' gUsuario stays unchanged when the user lookup fails.
             If LORVAVEX.PROCNASA.GLOBAL.gUsuario Is Nothing OrElse LORVAVEX.PROCNASA.GLOBAL.gUsuario.Login.Trim = "" Then
-                If LORVAVEX.PROCNASA.Classes.CLS_USUARIO.ExistUsuario_("LORVAVEX", "XXXX") Then
-                    LORVAVEX.PROCNASA.GLOBAL.gUsuario = LORVAVEX.PROCNASA.Classes.CLS_USUARIO.GetUsuaurioByLogin_("LORVAVEX")
+                If LORVAVEX.PROCNASA.Classes.CLS_USUARIO.ExistUsuario_(My.Settings.ServiceLogin, My.Settings.ServicePassword) Then
+                    LORVAVEX.PROCNASA.GLOBAL.gUsuario = LORVAVEX.PROCNASA.Classes.CLS_USUARIO.GetUsuaurioByLogin_(My.Settings.ServiceLogin)
                 End If
             End If
         End Sub
@@ -81,8 +81,8 @@ Namespace BusinessLayer
             End If
 
             If LORVAVEX.PROCNASA.GLOBAL.gUsuario Is Nothing OrElse LORVAVEX.PROCNASA.GLOBAL.gUsuario.Login.Trim = "" Then
-                If LORVAVEX.PROCNASA.Classes.CLS_USUARIO.ExistUsuario_("LORVAVEX", "XXXX") Then
-                    LORVAVEX.PROCNASA.GLOBAL.gUsuario = LORVAVEX.PROCNASA.Classes.CLS_USUARIO.GetUsuaurioByLogin_("LORVAVEX")
+                If LORVAVEX.PROCNASA.Classes.CLS_USUARIO.ExistUsuario_(My.Settings.ServiceLogin, My.Settings.ServicePassword) Then
+                    LORVAVEX.PROCNASA.GLOBAL.gUsuario = LORVAVEX.PROCNASA.Classes.CLS_USUARIO.GetUsuaurioByLogin_(My.Settings.ServiceLogin)
                 End If
             End If
 
@@ -753,8 +753,8 @@ Namespace BusinessLayer
 
         ''' <summary>
         ''' Builds the rate plan message from resource templates, posts it, and returns the raw
-        ''' response body. The plan is saved with Estatus 0 before the post, and saved again with 2
-        ''' when the response reports an error.
+        ''' response body. The plan is saved with Estatus 0 once the channel has answered, and saved
+        ''' again with 2 when the response reports an error.
         ''' </summary>
         Public Function ResponseInterfase(obj As CLS_RatePlanTCINFO, ServiceWindows As Boolean) As String
             ' grabar XML de salida. 
@@ -786,47 +786,49 @@ Namespace BusinessLayer
 
             mensaje = My.Resources.RatePlan
             mensaje = mensaje.Replace("@MessageID", MessageId.ToString)
-            mensaje = mensaje.Replace("@Username", objCLS_HotelTCInfo.UserName)
-            mensaje = mensaje.Replace("@Password", objCLS_HotelTCInfo.Password)
-            mensaje = mensaje.Replace("@HotelCode", obj.HotelCode)
+            ' Text from the records is escaped, so markup characters such as & or < stay data.
+            mensaje = mensaje.Replace("@Username", Security.SecurityElement.Escape(objCLS_HotelTCInfo.UserName))
+            mensaje = mensaje.Replace("@Password", Security.SecurityElement.Escape(objCLS_HotelTCInfo.Password))
+            mensaje = mensaje.Replace("@HotelCode", Security.SecurityElement.Escape(obj.HotelCode))
             mensaje = mensaje.Replace("@EchoToken", MessageId.ToString)
             ' The format has six placeholders, so the seventh argument (milliseconds) never
             ' appears. The result has a four-digit year and two-digit month, day, hour (0-23),
-            ' minute and second. Each part reads Now separately.
-            mensaje = mensaje.Replace("@TimeStamp", String.Format("{0}-{1}-{2}T{3}:{4}:{5}", Now.Year.ToString("0000"), Now.Month.ToString("00"), Now.Day.ToString("00"), Now.Hour.ToString("00"), Now.Minute.ToString("00"), Now.Second.ToString("00"), Now.Millisecond.ToString))
+            ' minute and second, all from one reading of Now.
+            Dim Stamp As Date = Now
+            mensaje = mensaje.Replace("@TimeStamp", String.Format("{0}-{1}-{2}T{3}:{4}:{5}", Stamp.Year.ToString("0000"), Stamp.Month.ToString("00"), Stamp.Day.ToString("00"), Stamp.Hour.ToString("00"), Stamp.Minute.ToString("00"), Stamp.Second.ToString("00"), Stamp.Millisecond.ToString))
             mensaje = mensaje.Replace("@Version", "1")
-            mensaje = mensaje.Replace("@MessageContentCode", obj.MessageContentCode)
-            mensaje = mensaje.Replace("@FechaCreacion", String.Format("{0}-{1}-{2}T{3}:{4}:{5}", Now.Year.ToString("0000"), Now.Month.ToString("00"), Now.Day.ToString("00"), Now.Hour.ToString("00"), Now.Minute.ToString("00"), Now.Second.ToString("00"), Now.Millisecond.ToString))
+            mensaje = mensaje.Replace("@MessageContentCode", Security.SecurityElement.Escape(obj.MessageContentCode))
+            mensaje = mensaje.Replace("@FechaCreacion", String.Format("{0}-{1}-{2}T{3}:{4}:{5}", Stamp.Year.ToString("0000"), Stamp.Month.ToString("00"), Stamp.Day.ToString("00"), Stamp.Hour.ToString("00"), Stamp.Minute.ToString("00"), Stamp.Second.ToString("00"), Stamp.Millisecond.ToString))
             ' Estatus 2 is what the error check below sets, so a plan whose last response held
             ' "Error" goes out as Overlay. The rate selection below still follows the stored
             ' RatePlanNotifType.
             If obj.Estatus = 2 Then
                 mensaje = mensaje.Replace("@RatePlanNotifType", "Overlay")
             Else
-                mensaje = mensaje.Replace("@RatePlanNotifType", obj.RatePlanNotifType)
+                mensaje = mensaje.Replace("@RatePlanNotifType", Security.SecurityElement.Escape(obj.RatePlanNotifType))
             End If
 
             ' Only the exact string "True" yields "1"; any other text, including "true", yields
             ' "0". IsCommissionable and IsPercent follow the same rule.
             mensaje = mensaje.Replace("@RestrictedDisplayIndicator", IIf(obj.RestrictedDisplayIndicator = "True", "1", "0"))
-            mensaje = mensaje.Replace("@RatePlanCode", obj.RatePlanCode)
-            mensaje = mensaje.Replace("@RatePlanCategory", obj.RatePlanCategory)
+            mensaje = mensaje.Replace("@RatePlanCode", Security.SecurityElement.Escape(obj.RatePlanCode))
+            mensaje = mensaje.Replace("@RatePlanCategory", Security.SecurityElement.Escape(obj.RatePlanCategory))
             mensaje = mensaje.Replace("@Start", obj.Start.ToString("yyyy-MM-dd"))
             mensaje = mensaje.Replace("@End", obj.Endd.ToString("yyyy-MM-dd"))
-            mensaje = mensaje.Replace("@CurrencyCode", obj.CurrencyCode)
-            mensaje = mensaje.Replace("@RatePlanStatusType", obj.RatePlanStatusType)
-            mensaje = mensaje.Replace("@MarketCode", obj.MarketCode)
+            mensaje = mensaje.Replace("@CurrencyCode", Security.SecurityElement.Escape(obj.CurrencyCode))
+            mensaje = mensaje.Replace("@RatePlanStatusType", Security.SecurityElement.Escape(obj.RatePlanStatusType))
+            mensaje = mensaje.Replace("@MarketCode", Security.SecurityElement.Escape(obj.MarketCode))
             mensaje = mensaje.Replace("@IsCommissionable", IIf(obj.IsCommissionable = "True", "1", "0"))
-            mensaje = mensaje.Replace("@RatePlanQualifier", obj.RatePlanQualifier)
+            mensaje = mensaje.Replace("@RatePlanQualifier", Security.SecurityElement.Escape(obj.RatePlanQualifier))
             ' IsPercent decides whether the amount is sent as a percent or as a fixed amount.
             mensaje = mensaje.Replace("@AP", IIf(obj.IsPercent = "True", "Percent", "Amount"))
             ' An amount is sent only for commissionable plans. Otherwise "0" goes out, whatever
             ' Amount holds.
-            mensaje = mensaje.Replace("@Amount", IIf(obj.IsCommissionable = "True", obj.Amount, "0"))
+            mensaje = mensaje.Replace("@Amount", IIf(obj.IsCommissionable = "True", Security.SecurityElement.Escape(obj.Amount), "0"))
             mensaje = mensaje.Replace("@DescriptionSS", "Short description")
-            mensaje = mensaje.Replace("@DescriptionSText", obj.DescriptionSText)
+            mensaje = mensaje.Replace("@DescriptionSText", Security.SecurityElement.Escape(obj.DescriptionSText))
             mensaje = mensaje.Replace("@DescriptionLL", "Long description")
-            mensaje = mensaje.Replace("@DescriptionLText", obj.DescriptionLText)
+            mensaje = mensaje.Replace("@DescriptionLText", Security.SecurityElement.Escape(obj.DescriptionLText))
 
             Dim Rate As String = String.Empty
             Dim _ObjCLS_Rate As New CLS_RateTCBAL
@@ -843,7 +845,7 @@ Namespace BusinessLayer
                     Dim _Rate As String = String.Empty
                     Dim _AgregarRate As Boolean = False
                     _Rate = My.Resources.Rate
-                    _Rate = _Rate.Replace("@InvTypeCode", objrate.InvTypeCode)
+                    _Rate = _Rate.Replace("@InvTypeCode", Security.SecurityElement.Escape(objrate.InvTypeCode))
                     'validaciones para determinar Inicio y Fin del Rate
                     Dim FiltroStart As String
                     Dim FiltroEndd As String
@@ -879,9 +881,9 @@ Namespace BusinessLayer
                     _Rate = _Rate.Replace("@Mon", IIf(objrate.Mon, "1", "0"))
                     _Rate = _Rate.Replace("@Fri", IIf(objrate.Fri, "1", "0"))
 
-                    _Rate = _Rate.Replace("@CurrencyCode", objrate.CurrencyCode)
-                    _Rate = _Rate.Replace("@UnitMultiplier", objrate.UnitMultiplier)
-                    _Rate = _Rate.Replace("@RateTimeUnit", objrate.RateTimeUnit)
+                    _Rate = _Rate.Replace("@CurrencyCode", Security.SecurityElement.Escape(objrate.CurrencyCode))
+                    _Rate = _Rate.Replace("@UnitMultiplier", Security.SecurityElement.Escape(objrate.UnitMultiplier))
+                    _Rate = _Rate.Replace("@RateTimeUnit", Security.SecurityElement.Escape(objrate.RateTimeUnit))
                     Dim BaseByGuestAmt As String = String.Empty
                     Dim _BaseByGuestAmt As String = String.Empty
 
@@ -895,9 +897,9 @@ Namespace BusinessLayer
                             ' placeholders. Reusing the filled string would repeat the first row's
                             ' values.
                             _BaseByGuestAmt = My.Resources.RateBase
-                            _BaseByGuestAmt = _BaseByGuestAmt.Replace("@AgeQualifyingCode", objRateBase.AgeQualifyingCode)
-                            _BaseByGuestAmt = _BaseByGuestAmt.Replace("@NumberOfGuests", objRateBase.NumberOfGuests)
-                            _BaseByGuestAmt = _BaseByGuestAmt.Replace("@AmountBeforeTax", objRateBase.AmountBeforeTax)
+                            _BaseByGuestAmt = _BaseByGuestAmt.Replace("@AgeQualifyingCode", Security.SecurityElement.Escape(objRateBase.AgeQualifyingCode))
+                            _BaseByGuestAmt = _BaseByGuestAmt.Replace("@NumberOfGuests", Security.SecurityElement.Escape(objRateBase.NumberOfGuests))
+                            _BaseByGuestAmt = _BaseByGuestAmt.Replace("@AmountBeforeTax", Security.SecurityElement.Escape(objRateBase.AmountBeforeTax))
                             ' Rows are joined, each ended by CRLF, and inserted into the rate as
                             ' one block.
                             BaseByGuestAmt = BaseByGuestAmt & _BaseByGuestAmt & vbCrLf
@@ -910,8 +912,8 @@ Namespace BusinessLayer
                     If lstrateAdic.Count > 0 Then
                         For Each objRateAdicional As CLS_RateAdicTCINFO In lstrateAdic
                             _AdditionalGuestAmount = My.Resources.RateAdic
-                            _AdditionalGuestAmount = _AdditionalGuestAmount.Replace("@Amount", objRateAdicional.Amount)
-                            _AdditionalGuestAmount = _AdditionalGuestAmount.Replace("@AgeQualifyingCode", objRateAdicional.AgeQualifyingCode)
+                            _AdditionalGuestAmount = _AdditionalGuestAmount.Replace("@Amount", Security.SecurityElement.Escape(objRateAdicional.Amount))
+                            _AdditionalGuestAmount = _AdditionalGuestAmount.Replace("@AgeQualifyingCode", Security.SecurityElement.Escape(objRateAdicional.AgeQualifyingCode))
                             AdditionalGuestAmount = AdditionalGuestAmount & _AdditionalGuestAmount & vbCrLf
                         Next
                     End If
@@ -936,11 +938,6 @@ Namespace BusinessLayer
                     Rate = ""
                 End If
             End If
-            ' Estatus and Sync are reset and saved before the post. If the request throws, the
-            ' saved record keeps 0, and Sync 0 means a later send uses the full rate dates again.
-            obj.Estatus = 0
-            obj.Sync = 0
-            Save(obj)
             ' Without rates, no <Rates> wrapper is written and @Rates becomes empty.
             If Rate = "" Then
             Else
@@ -950,10 +947,9 @@ Namespace BusinessLayer
             ' Rates go in last, after every plan-level Replace, so those replacements never run
             ' over text taken from rate data.
             mensaje = mensaje.Replace("@Rates", Rate)
-            ' Encoding.ASCII turns every non-ASCII character into "?", so accented text in
-            ' descriptions or codes loses letters. The bytes are still valid UTF-8, matching the
-            ' declared charset.
-            Dim byteArray As Byte() = Text.Encoding.ASCII.GetBytes(mensaje)
+            ' The body is encoded as UTF-8, the declared charset, so accented text in descriptions
+            ' or codes goes out as written.
+            Dim byteArray As Byte() = Text.Encoding.UTF8.GetBytes(mensaje)
 
             ' The outgoing bytes are stored before the post, so a copy exists even when the post
             ' fails. The copy includes the user name and password taken from the hotel record.
@@ -969,22 +965,29 @@ Namespace BusinessLayer
             request.Timeout = 15000
             request.Headers.Add("SOAPAction", "URI-of-action")
 
-            Dim dataStream As IO.Stream = request.GetRequestStream()
-            dataStream.Write(byteArray, 0, byteArray.Length)
-            dataStream.Close()
+            Using dataStream As IO.Stream = request.GetRequestStream()
+                dataStream.Write(byteArray, 0, byteArray.Length)
+            End Using
             ' GetResponse throws a WebException for a non-success HTTP status, so the check below
             ' only ever sees bodies of successful responses.
-            Dim myResponse As Net.WebResponse = request.GetResponse()
-            Dim myDataStream As IO.Stream = CType(myResponse, Net.HttpWebResponse).GetResponseStream()
-            Dim myStreamReader As New IO.StreamReader(myDataStream)
-            Dim strStatus As String = myStreamReader.ReadToEnd()
-            myStreamReader.Close()
+            Dim strStatus As String
+            Using myResponse As Net.WebResponse = request.GetResponse()
+                Dim myDataStream As IO.Stream = CType(myResponse, Net.HttpWebResponse).GetResponseStream()
+                Dim myStreamReader As New IO.StreamReader(myDataStream)
+                strStatus = myStreamReader.ReadToEnd()
+                myStreamReader.Close()
+            End Using
+            ' Estatus and Sync are reset and saved once the channel has answered. If the request
+            ' throws, the record stays pending; Sync 0 means a later send uses the full rate dates.
+            obj.Estatus = 0
+            obj.Sync = 0
+            Save(obj)
 
             Call SetNewMensaje(strStatus, ServiceWindows)
 
             ' This is a plain, case-sensitive substring test on the response body. Only a body
             ' containing "Error" sets Estatus 2, and only when the plan did not arrive with 2. An
-            ' exception from the request leaves the status saved as 0.
+            ' exception from the request leaves the status as it was.
             If strStatus.Contains("Error") And Estatus <> 2 Then
                 obj.Estatus = 2
                 Save(obj)
@@ -1438,8 +1441,8 @@ Namespace BusinessLayer
             End If
             Dim _ObjCLS_Rate As New CLS_RateTCBAL
             Dim _ObjCLS_RateCollection As Collections.Generic.List(Of CLS_RateTCINFO)
-            ' Rates are looked up by RatePlanCode, with both flags False.
-            _ObjCLS_RateCollection = _ObjCLS_Rate.GetRates(_objratePlan.RatePlanCode, False, False)
+            ' Rates are looked up by RateList, as the send does, with both flags False.
+            _ObjCLS_RateCollection = _ObjCLS_Rate.GetRates(_objratePlan.RateList, False, False)
             If _ObjCLS_RateCollection.Count > 0 Then
                 For Each objrate As CLS_RateTCINFO In _ObjCLS_RateCollection
                     If objrate.Start < _objratePlan.Start Then

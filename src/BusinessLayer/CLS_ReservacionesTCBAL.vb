@@ -59,8 +59,8 @@ Public Class CLS_ReservacionesTCBAL
             End With
         End If
         If (LORVAVEX.PROCNASA.GLOBAL.gUsuario Is Nothing OrElse LORVAVEX.PROCNASA.GLOBAL.gUsuario.Login.Trim = "") Then
-            If (LORVAVEX.PROCNASA.Classes.CLS_USUARIO.ExistUsuario_("LORVAVEX", "XXXX")) Then
-                LORVAVEX.PROCNASA.GLOBAL.gUsuario = LORVAVEX.PROCNASA.Classes.CLS_USUARIO.GetUsuaurioByLogin_("LORVAVEX")
+            If (LORVAVEX.PROCNASA.Classes.CLS_USUARIO.ExistUsuario_(My.Settings.ServiceLogin, My.Settings.ServicePassword)) Then
+                LORVAVEX.PROCNASA.GLOBAL.gUsuario = LORVAVEX.PROCNASA.Classes.CLS_USUARIO.GetUsuaurioByLogin_(My.Settings.ServiceLogin)
             End If
 
         End If
@@ -83,8 +83,8 @@ Public Class CLS_ReservacionesTCBAL
             End With
         End If
         If (LORVAVEX.PROCNASA.GLOBAL.gUsuario Is Nothing OrElse LORVAVEX.PROCNASA.GLOBAL.gUsuario.Login.Trim = "") Then
-            If (LORVAVEX.PROCNASA.Classes.CLS_USUARIO.ExistUsuario_("LORVAVEX", "XXXX")) Then
-                LORVAVEX.PROCNASA.GLOBAL.gUsuario = LORVAVEX.PROCNASA.Classes.CLS_USUARIO.GetUsuaurioByLogin_("LORVAVEX")
+            If (LORVAVEX.PROCNASA.Classes.CLS_USUARIO.ExistUsuario_(My.Settings.ServiceLogin, My.Settings.ServicePassword)) Then
+                LORVAVEX.PROCNASA.GLOBAL.gUsuario = LORVAVEX.PROCNASA.Classes.CLS_USUARIO.GetUsuaurioByLogin_(My.Settings.ServiceLogin)
             End If
 
         End If
@@ -1420,9 +1420,10 @@ Public Class CLS_ReservacionesTCBAL
                     Estatus = "C"
             End Select
 
-            ' DateDiff by day counts date boundaries, that is, nights. A same-day stay gives 0,
-            ' and the Double division below then yields Infinity or NaN instead of throwing.
+            ' DateDiff by day counts date boundaries, that is, nights. A same-day stay counts as
+            ' one night, so the division below always has a divisor.
             Dim diasEstancia As Double = DateDiff(DateInterval.Day, DateTime.Parse(.Start), DateTime.Parse(.Endd))
+            If diasEstancia = 0 Then diasEstancia = 1
             ' Nightly rate = (after-tax total, or the before-tax total when the after-tax text is
             ' empty, plus all enhancement amounts) / nights. For example, "300" after tax,
             ' enhancements of 30 and 3 nights give (300 + 30) / 3 = 110.
@@ -1633,16 +1634,18 @@ Public Class CLS_ReservacionesTCBAL
 
 
             'Encabezado
-            xml = xml.Replace("@MessageID", obj.MessageId)
-            xml = xml.Replace("@Username", hotelInfo.UserName)
-            xml = xml.Replace("@Password", hotelInfo.Password)
-            xml = xml.Replace("@UniqueID", obj.UniqueID)
+            ' Text from the records is escaped, so markup characters such as & or < stay data.
+            xml = xml.Replace("@MessageID", Security.SecurityElement.Escape(obj.MessageId))
+            xml = xml.Replace("@Username", Security.SecurityElement.Escape(hotelInfo.UserName))
+            xml = xml.Replace("@Password", Security.SecurityElement.Escape(hotelInfo.Password))
+            xml = xml.Replace("@UniqueID", Security.SecurityElement.Escape(obj.UniqueID))
             xml = xml.Replace("@PmsID", obj.IdPMS) '--TravelClick Value Response AA
-            xml = xml.Replace("@EchoToken", obj.EchoToken) 'obligatorio en la respuesta se debe mandar exactamente totalmente IGUAL al que mandan
+            xml = xml.Replace("@EchoToken", Security.SecurityElement.Escape(obj.EchoToken)) 'obligatorio en la respuesta se debe mandar exactamente totalmente IGUAL al que mandan
 
 
             'Partes dinamicas encabezado
-            xml = xml.Replace("@TimeStamp", String.Format("{0}-{1}-{2}T{3}:{4}:{5}", Now.Year.ToString("0000"), Now.Month.ToString("00"), Now.Day.ToString("00"), Now.Hour.ToString("00"), Now.Minute.ToString("00"), Now.Second.ToString("00"), Now.Millisecond.ToString()))
+            Dim Stamp As Date = Now
+            xml = xml.Replace("@TimeStamp", String.Format("{0}-{1}-{2}T{3}:{4}:{5}", Stamp.Year.ToString("0000"), Stamp.Month.ToString("00"), Stamp.Day.ToString("00"), Stamp.Hour.ToString("00"), Stamp.Minute.ToString("00"), Stamp.Second.ToString("00"), Stamp.Millisecond.ToString()))
 
             ' New (1) and modified (2) bookings both report ResID_Type 14, and only a cancellation
             ' (3) reports 15. Any other Estatus leaves @ResResponseType and @ResID_Type unreplaced
@@ -1695,9 +1698,8 @@ Public Class CLS_ReservacionesTCBAL
                 xml = xml.Replace("@Warnings", "")
             End If
 
-            ' Encoding.ASCII turns every non-ASCII character into '?', so accented names reach the
-            ' output as '?'.
-            Dim xmlbyte() As Byte = System.Text.Encoding.ASCII.GetBytes(xml)
+            ' The file is written as UTF-8, the encoding its XML declaration names.
+            Dim xmlbyte() As Byte = System.Text.Encoding.UTF8.GetBytes(xml)
 
             'Guardamos El Xml
             Call SaveXML("Resrva", xmlbyte)
@@ -1726,14 +1728,16 @@ Public Class CLS_ReservacionesTCBAL
             'Leer Xml
             xml = My.Resources.New_Reservation
             'Encabezado
-            xml = xml.Replace("@MessageID", obj.MessageId)
-            xml = xml.Replace("@Username", HotelInfo.UserName)
-            xml = xml.Replace("@Password", HotelInfo.Password)
-            xml = xml.Replace("@UniqueID", obj.UniqueID)
+            ' Text from the records is escaped, so markup characters such as & or < stay data.
+            xml = xml.Replace("@MessageID", Security.SecurityElement.Escape(obj.MessageId))
+            xml = xml.Replace("@Username", Security.SecurityElement.Escape(HotelInfo.UserName))
+            xml = xml.Replace("@Password", Security.SecurityElement.Escape(HotelInfo.Password))
+            xml = xml.Replace("@UniqueID", Security.SecurityElement.Escape(obj.UniqueID))
             xml = xml.Replace("@PmsID", obj.IdPMS) '--TravelClick Value Response AA
-            xml = xml.Replace("@EchoToken", obj.EchoToken) 'obligatorio en la respuesta se debe mandar exactamente totalmente IGUAL al que mandan
+            xml = xml.Replace("@EchoToken", Security.SecurityElement.Escape(obj.EchoToken)) 'obligatorio en la respuesta se debe mandar exactamente totalmente IGUAL al que mandan
             'Partes dinamicas encabezado
-            xml = xml.Replace("@TimeStamp", String.Format("{0}-{1}-{2}T{3}:{4}:{5}", Now.Year.ToString("0000"), Now.Month.ToString("00"), Now.Day.ToString("00"), Now.Hour.ToString("00"), Now.Minute.ToString("00"), Now.Second.ToString("00"), Now.Millisecond.ToString()))
+            Dim Stamp As Date = Now
+            xml = xml.Replace("@TimeStamp", String.Format("{0}-{1}-{2}T{3}:{4}:{5}", Stamp.Year.ToString("0000"), Stamp.Month.ToString("00"), Stamp.Day.ToString("00"), Stamp.Hour.ToString("00"), Stamp.Minute.ToString("00"), Stamp.Second.ToString("00"), Stamp.Millisecond.ToString()))
             Select Case obj.Estatus
                 Case 1
                     xml = xml.Replace("@ResResponseType", "Committed")
@@ -1772,35 +1776,36 @@ Public Class CLS_ReservacionesTCBAL
                 xml = xml.Replace("@Warnings", "")
             End If
             ' The XML is saved before the POST, so a copy exists even when sending fails.
-            Dim xmlbyte() As Byte = System.Text.Encoding.ASCII.GetBytes(xml)
+            Dim xmlbyte() As Byte = System.Text.Encoding.UTF8.GetBytes(xml)
             'Guardamos El Xml
             SaveXML("Resrva", xmlbyte)
 
 
             request.Method = "POST"
-            ' This is the byte count of the ASCII payload, which equals its character count. It
-            ' must be set before GetRequestStream is called.
+            ' This is the byte count of the UTF-8 payload. It must be set before GetRequestStream is
+            ' called.
             request.ContentLength = xmlbyte.Length
             request.ContentType = "text/xml; charset=UTF-8"
             ' 15000 ms, that is, 15 seconds for the request.
             request.Timeout = 15000
             request.Headers.Add("SOAPAction", "URI-of-action")
 
-            Dim requestStream1 As System.IO.Stream = request.GetRequestStream()
-            requestStream1.Write(xmlbyte, 0, xmlbyte.Length)
-            requestStream1.Close()
+            Using requestStream1 As System.IO.Stream = request.GetRequestStream()
+                requestStream1.Write(xmlbyte, 0, xmlbyte.Length)
+            End Using
             ' GetResponse throws on HTTP error statuses and on timeout. The catch below rethrows
             ' with the method name, and SetNewMensaje is then never called.
-            Dim myWebResponse As System.Net.WebResponse = request.GetResponse()
-            Dim myWebStream As System.IO.Stream = myWebResponse.GetResponseStream()
-            Dim MyStreamReader As New System.IO.StreamReader(myWebStream)
-            Dim ResponseString As String = MyStreamReader.ReadToEnd()
-            MyStreamReader.Close()
+            Using myWebResponse As System.Net.WebResponse = request.GetResponse()
+                Dim myWebStream As System.IO.Stream = myWebResponse.GetResponseStream()
+                Dim MyStreamReader As New System.IO.StreamReader(myWebStream)
+                Dim ResponseString As String = MyStreamReader.ReadToEnd()
+                MyStreamReader.Close()
 
-            ' The reply is handed on together with the ServiceWindows flag before it is returned.
-            Call SetNewMensaje(ResponseString, ServiceWindows)
+                ' The reply is handed on together with the ServiceWindows flag before it is returned.
+                Call SetNewMensaje(ResponseString, ServiceWindows)
 
-            Return ResponseString
+                Return ResponseString
+            End Using
 
         Catch ex As Exception
             Throw New Exception(String.Format("CLS_ReservacionesTCDAL.ResponseInterfaseBackEnd: {0}", ex.Message))
@@ -2033,8 +2038,7 @@ Public Class CLS_ReservacionesTCBAL
     Public Function SetReservaBackEnd(ByVal InvTypeCodeInfo As CLS_InvTypeCodeTCINFO, ByVal ProfileF4Info As cls_ProfilesF4TCInfo, ByVal RateplanInfo As CLS_RatePlanTCINFO, ByVal EntityObject As CLS_ReservacionesTCINFO, Registro_Info As FrontCore.EntityObjects.CLS_DB_DATOS_Info) As CLS_DB_DATOS_Info
 
         ' Copies the reservation into Registro_Info field by field and returns the same object.
-        ' Any exception is swallowed. The function then returns Nothing and leaves Registro_Info
-        ' partly filled, so callers must check for Nothing.
+        ' Any exception is rethrown with the method name.
         Try
             Dim RatePlanBAL As New eRevMaxCore.BusinessLayer.CLS_RatePlanTCBAL
             With EntityObject
@@ -2053,6 +2057,7 @@ Public Class CLS_ReservacionesTCBAL
                 End Select
 
                 Dim diasEstancia As Double = DateDiff(DateInterval.Day, DateTime.Parse(.Start), DateTime.Parse(.Endd))
+                If diasEstancia = 0 Then diasEstancia = 1
                 ' The rate per night comes from the after-tax total only. Unlike
                 ' CadenaReservaServer1, enhancements are not added here.
                 Dim Tarifa1 As Double = (If(String.IsNullOrEmpty(.AmountAfterTax), 0.0, Convert.ToDouble(.AmountAfterTax))) / diasEstancia
@@ -2099,7 +2104,7 @@ Public Class CLS_ReservacionesTCBAL
                 Registro_Info.fhaentda = If(String.IsNullOrEmpty(.Start), "", .Start)
                 Registro_Info.fhasalda = If(String.IsNullOrEmpty(.Endd), "", .Endd)
                 Registro_Info.numhabda = 0
-                Registro_Info.observda2 = String.Format("Observda2=#Res TC:{0}", .ResID_Value)
+                Registro_Info.observda2 = String.Format("#Res TC:{0}", .ResID_Value)
                 Registro_Info.dirda = If(String.IsNullOrEmpty(.AddressLine), "", EliminarEspeciales(If(.AddressLine.Length > 100, .AddressLine.Substring(0, 100).ToUpper(), .AddressLine.ToUpper), "¡¢£¤¥¦§¨©ª«¬®¯°±²³´µ¶·¸¹º»¼½¾¿ÀÂÃÄÅÆÇÈÊËÌÎÏÐÑÒÔÕÖ×ØÙÛÜÝÞßàâãäåæçèêëìîïðñòôõö÷øùûüýþÿŒœŠšŸƒ†‡•…‰€™", "?"))
                 Registro_Info.telda = String.Format("Market Code: {0} Rate Plan: {1} Room Type: {2} Source Of Buisnes: {3} ", .MarketCode, .RatePlanCode, .RoomTypeCode, .SourceOfBusiness)
                 Registro_Info.paisda = If(String.IsNullOrEmpty(.CountryName), "", EliminarEspeciales(.CountryName.ToUpper, "¡¢£¤¥¦§¨©ª«¬®¯°±²³´µ¶·¸¹º»¼½¾¿ÀÂÃÄÅÆÇÈÊËÌÎÏÐÑÒÔÕÖ×ØÙÛÜÝÞßàâãäåæçèêëìîïðñòôõö÷øùûüýþÿŒœŠšŸƒ†‡•…‰€™", "?"))
@@ -2130,8 +2135,8 @@ Public Class CLS_ReservacionesTCBAL
                 End If
                 Registro_Info.creditoda = "N"
                 ' Count is converted without an empty check, so an empty or non-numeric Count
-                ' throws and the method returns Nothing. Count2 and MembershipID fall back to 0
-                ' when empty.
+                ' throws and the error is rethrown. Count2 and MembershipID fall back to 0 when
+                ' empty.
                 Registro_Info.numperda = CDec(.Count)
                 Registro_Info.numninda = If(String.IsNullOrEmpty(.Count2), 0, CDec(.Count2))
                 Registro_Info.fharegda = String.Format("{0}-{1}-{2}", Now.Year.ToString("0000"), Now.Month.ToString("00"), Now.Day.ToString("00"))
@@ -2179,6 +2184,7 @@ Public Class CLS_ReservacionesTCBAL
             End With
             Return Registro_Info
         Catch ex As Exception
+            Throw New Exception(String.Format("CLS_ReservacionesTCBAL.SetReservaBackEnd: {0}", ex.Message))
         End Try
 
     End Function

@@ -68,8 +68,8 @@ Public Class CLS_RestrictionTCBAL
         ' The global user is filled only when it is absent or blank, and only if ExistUsuario_
         ' finds the login. Otherwise it stays as it was.
         If sys_PROCNASA.GLOBAL.gUsuario Is Nothing OrElse sys_PROCNASA.GLOBAL.gUsuario.Login.Trim = "" Then
-            If sys_PROCNASA.Classes.CLS_USUARIO.ExistUsuario_("LORVAVEX", "XXXX") = True Then
-                sys_PROCNASA.GLOBAL.gUsuario = sys_PROCNASA.Classes.CLS_USUARIO.GetUsuaurioByLogin_("LORVAVEX")
+            If sys_PROCNASA.Classes.CLS_USUARIO.ExistUsuario_(My.Settings.ServiceLogin, My.Settings.ServicePassword) = True Then
+                sys_PROCNASA.GLOBAL.gUsuario = sys_PROCNASA.Classes.CLS_USUARIO.GetUsuaurioByLogin_(My.Settings.ServiceLogin)
             End If
         End If
     End Sub
@@ -93,8 +93,8 @@ Public Class CLS_RestrictionTCBAL
         End If
 
         If sys_PROCNASA.GLOBAL.gUsuario Is Nothing OrElse sys_PROCNASA.GLOBAL.gUsuario.Login.Trim = "" Then
-            If sys_PROCNASA.Classes.CLS_USUARIO.ExistUsuario_("LORVAVEX", "XXXX") = True Then
-                sys_PROCNASA.GLOBAL.gUsuario = sys_PROCNASA.Classes.CLS_USUARIO.GetUsuaurioByLogin_("LORVAVEX")
+            If sys_PROCNASA.Classes.CLS_USUARIO.ExistUsuario_(My.Settings.ServiceLogin, My.Settings.ServicePassword) = True Then
+                sys_PROCNASA.GLOBAL.gUsuario = sys_PROCNASA.Classes.CLS_USUARIO.GetUsuaurioByLogin_(My.Settings.ServiceLogin)
             End If
         End If
     End Sub
@@ -647,21 +647,24 @@ Public Class CLS_RestrictionTCBAL
         xmlMsg = My.Resources.Restriction
 
         xmlMsg = xmlMsg.Replace("@MessageID", MsgId)
-        xmlMsg = xmlMsg.Replace("@Username", ObjHT.UserName)
-        xmlMsg = xmlMsg.Replace("@Password", ObjHT.Password)
-        xmlMsg = xmlMsg.Replace("@HotelCode", obj.HotelCode)
+        ' Text from the records is escaped, so markup characters such as & or < stay data.
+        xmlMsg = xmlMsg.Replace("@Username", Security.SecurityElement.Escape(ObjHT.UserName))
+        xmlMsg = xmlMsg.Replace("@Password", Security.SecurityElement.Escape(ObjHT.Password))
+        xmlMsg = xmlMsg.Replace("@HotelCode", Security.SecurityElement.Escape(obj.HotelCode))
         xmlMsg = xmlMsg.Replace("@EchoToken", MsgId)
-        ' Local time at second precision with no zone offset, shaped yyyy-MM-ddTHH:mm:ss.
-        xmlMsg = xmlMsg.Replace("@TimeStamp", String.Format("{0}-{1}-{2}T{3}:{4}:{5}", DateAndTime.Now.Year.ToString("0000"),
-                                                                                                    DateAndTime.Now.Month.ToString("00"),
-                                                                                                    DateAndTime.Now.Day.ToString("00"),
-                                                                                                    DateAndTime.Now.Hour.ToString("00"),
-                                                                                                    DateAndTime.Now.Minute.ToString("00"),
-                                                                                                    DateAndTime.Now.Second.ToString("00"),
-                                                                                                   DateAndTime.Now.Millisecond.ToString))
+        ' Local time at second precision with no zone offset, shaped yyyy-MM-ddTHH:mm:ss, from one
+        ' reading of the clock.
+        Dim Stamp As Date = DateAndTime.Now
+        xmlMsg = xmlMsg.Replace("@TimeStamp", String.Format("{0}-{1}-{2}T{3}:{4}:{5}", Stamp.Year.ToString("0000"),
+                                                                                                    Stamp.Month.ToString("00"),
+                                                                                                    Stamp.Day.ToString("00"),
+                                                                                                    Stamp.Hour.ToString("00"),
+                                                                                                    Stamp.Minute.ToString("00"),
+                                                                                                    Stamp.Second.ToString("00"),
+                                                                                                   Stamp.Millisecond.ToString))
         xmlMsg = xmlMsg.Replace("@Version", "1.001")
         xmlMsg = xmlMsg.Replace("@TransactionIdentifier", MsgId)
-        xmlMsg = xmlMsg.Replace("@MessageContentCode", obj.MessageContentCode)
+        xmlMsg = xmlMsg.Replace("@MessageContentCode", Security.SecurityElement.Escape(obj.MessageContentCode))
 
         Dim RestMsg As String = String.Empty
         RestMsg = My.Resources.RestrictionMsg
@@ -711,18 +714,18 @@ Public Class CLS_RestrictionTCBAL
             ' written.
             Select Case obj.MessageContentCode
                 Case "2"
-                    codes = "RatePlanCode=""" & obj.RatePlanCode & """"
+                    codes = "RatePlanCode=""" & Security.SecurityElement.Escape(obj.RatePlanCode) & """"
                 Case "6"
                     codes = ""
                 Case "1"
                     ' For code 1 the stored InvTypeCode is mapped through
                     ' GetEntityObjectByClaveFront. When that lookup gives an empty Clave, the
                     ' trimmed stored value is sent instead.
-                    codes = "InvTypeCode=""" & If(New CLS_InvTypeCodeTCBAL().GetEntityObjectByClaveFront(obj.InvTypeCode).Clave = "", obj.InvTypeCode.Trim, New CLS_InvTypeCodeTCBAL().GetEntityObjectByClaveFront(obj.InvTypeCode).Clave) & """"
+                    codes = "InvTypeCode=""" & Security.SecurityElement.Escape(If(New CLS_InvTypeCodeTCBAL().GetEntityObjectByClaveFront(obj.InvTypeCode).Clave = "", obj.InvTypeCode.Trim, New CLS_InvTypeCodeTCBAL().GetEntityObjectByClaveFront(obj.InvTypeCode).Clave)) & """"
                 Case "3"
                     ' Code 3 sends RatePlanCode and InvTypeCode as stored, without the mapping
                     ' done for code 1.
-                    codes = "RatePlanCode=""" & obj.RatePlanCode & """ InvTypeCode=""" & obj.InvTypeCode & """"
+                    codes = "RatePlanCode=""" & Security.SecurityElement.Escape(obj.RatePlanCode) & """ InvTypeCode=""" & Security.SecurityElement.Escape(obj.InvTypeCode) & """"
             End Select
 
             ' The placeholder receives whole attributes rather than a bare code. For code 3 it
@@ -736,7 +739,7 @@ Public Class CLS_RestrictionTCBAL
             RestMsg = RestMsg.Replace("@Fri", IIf(obj.Fri = True, "1", "0"))
             RestMsg = RestMsg.Replace("@Sat", IIf(obj.Sat = True, "1", "0"))
             RestMsg = RestMsg.Replace("@Sun", IIf(obj.Sun = True, "1", "0"))
-            RestMsg = RestMsg.Replace("@Status", obj.Status)
+            RestMsg = RestMsg.Replace("@Status", Security.SecurityElement.Escape(obj.Status))
             ' resid is drawn for every message, Boxed or not, so each call that gets here stores
             ' at least one more MsgId row.
             Dim resid = New CLS_MsgIdTCBAL().Save(New EntityObjects.CLS_MsgIdTCINFO With {.Id = 0, .Origen = BookName})
@@ -747,22 +750,16 @@ Public Class CLS_RestrictionTCBAL
                 ' its own id resida.
                 RestMsg = RestMsg.Replace("@Restriction", "Departure").Replace("@UniqueID", resid) & RestMsg.Replace("@Restriction", "Arrival").Replace("@UniqueID", resida)
             Else
-                RestMsg = RestMsg.Replace("@Restriction", obj.Restriction)
+                RestMsg = RestMsg.Replace("@Restriction", Security.SecurityElement.Escape(obj.Restriction))
                 RestMsg = RestMsg.Replace("@UniqueID", resid)
             End If
             ' The restriction block goes in after every header placeholder is filled, so the
             ' header replacements never touch text inside it.
             xmlMsg = xmlMsg.Replace("@AvailStatusMessage", RestMsg)
-            ' The record is saved with Estatus 0 and Sync 0 before the POST. A timeout or HTTP
-            ' error thrown below therefore leaves it marked as processed.
-            obj.Estatus = 0
-            obj.Sync = 0
-            Save(obj)
-
             Dim byteArray As Byte()
-            ' Encoding.ASCII turns any non-ASCII character into "?". ContentLength is taken from
-            ' this byte count, so both must come from the same array.
-            byteArray = System.Text.Encoding.ASCII.GetBytes(xmlMsg)
+            ' The body is sent as UTF-8, as its header says. ContentLength is taken from this byte
+            ' count, so both must come from the same array.
+            byteArray = System.Text.Encoding.UTF8.GetBytes(xmlMsg)
             ' SaveXML gets the payload before the request is made, so it runs even when the send
             ' fails.
             SaveXML("Rest", byteArray)
@@ -772,24 +769,29 @@ Public Class CLS_RestrictionTCBAL
             myRequest.ContentLength = byteArray.Length
             myRequest.ContentType = "text/xml; charset=UTF-8"
             ' The limit is 15 seconds. On a timeout or an error status, GetResponse throws
-            ' WebException, which this method does not catch.
+            ' WebException, which this method does not catch, and the record stays pending.
             myRequest.Timeout = 15000
 
             myRequest.Headers.Add("SOAPAction", "URI-of-action")
-            Dim dataStream As IO.Stream = myRequest.GetRequestStream()
-            dataStream.Write(byteArray, 0, byteArray.Length)
-            dataStream.Close()
+            Using dataStream As IO.Stream = myRequest.GetRequestStream()
+                dataStream.Write(byteArray, 0, byteArray.Length)
+            End Using
 
-            Dim response As System.Net.HttpWebResponse = CType(myRequest.GetResponse(), System.Net.HttpWebResponse)
+            Using response As System.Net.HttpWebResponse = CType(myRequest.GetResponse(), System.Net.HttpWebResponse)
 
-            Dim streamDatos As IO.Stream = response.GetResponseStream()
-            Dim reader As New IO.StreamReader(streamDatos)
-            Dim StrVuelta As String = reader.ReadToEnd()
-            reader.Close()
-            ' The raw response text goes to SetNewMensaje and is also returned.
-            SetNewMensaje(StrVuelta, ServiceWindows)
+                Dim streamDatos As IO.Stream = response.GetResponseStream()
+                Dim reader As New IO.StreamReader(streamDatos)
+                Dim StrVuelta As String = reader.ReadToEnd()
+                reader.Close()
+                ' The record is saved with Estatus 0 and Sync 0 once the channel has answered.
+                obj.Estatus = 0
+                obj.Sync = 0
+                Save(obj)
+                ' The raw response text goes to SetNewMensaje and is also returned.
+                SetNewMensaje(StrVuelta, ServiceWindows)
 
-            Return StrVuelta
+                Return StrVuelta
+            End Using
 
         End If
 

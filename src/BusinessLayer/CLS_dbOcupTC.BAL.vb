@@ -34,8 +34,8 @@ Namespace BusinessLayer
 
             ' If the user check fails, gUsuario keeps its previous value, which may be Nothing.
             If gUsuario Is Nothing OrElse gUsuario.Login.Trim = "" Then
-                If Classes.CLS_USUARIO.ExistUsuario_("LORVAVEX", "XXXX") Then
-                    gUsuario = Classes.CLS_USUARIO.GetUsuaurioByLogin_("LORVAVEX")
+                If Classes.CLS_USUARIO.ExistUsuario_(My.Settings.ServiceLogin, My.Settings.ServicePassword) Then
+                    gUsuario = Classes.CLS_USUARIO.GetUsuaurioByLogin_(My.Settings.ServiceLogin)
                 End If
             End If
         End Sub
@@ -55,8 +55,8 @@ Namespace BusinessLayer
             End If
 
             If gUsuario Is Nothing OrElse gUsuario.Login.Trim = "" Then
-                If Classes.CLS_USUARIO.ExistUsuario_("LORVAVEX", "XXXX") Then
-                    gUsuario = Classes.CLS_USUARIO.GetUsuaurioByLogin_("LORVAVEX")
+                If Classes.CLS_USUARIO.ExistUsuario_(My.Settings.ServiceLogin, My.Settings.ServicePassword) Then
+                    gUsuario = Classes.CLS_USUARIO.GetUsuaurioByLogin_(My.Settings.ServiceLogin)
                 End If
             End If
         End Sub
@@ -492,7 +492,7 @@ Namespace BusinessLayer
             End If
         End Sub
         Public Function SetOcupacion_V2(HotelInfo As EntityObjects.CLS_HotelTCInfo, Grupo As String, fhaInicial As Date, fhaFinal As Date, ServiceWindows As Boolean) As List(Of EntityObjects.CLS_dbOcupTCINFO)
-            Call SetNewMensaje(String.Format("Obteniendo Ocupacion HotelCode: {0} Hab: {1}", HotelInfo.HotelCode, Grupo, ServiceWindows), True) 'BajaLog 13-Jun-2024
+            Call SetNewMensaje(String.Format("Obteniendo Ocupacion HotelCode: {0} Hab: {1}", HotelInfo.HotelCode, Grupo), ServiceWindows) 'BajaLog 13-Jun-2024
             ' When HotelInfo.Id is not positive, the function reaches End Function without a
             ' Return, so the caller gets Nothing instead of an empty list.
             If (HotelInfo.Id > 0) Then
@@ -629,13 +629,14 @@ Namespace BusinessLayer
         End Function
 
         ''' <summary>
-        ''' Any exception is swallowed, and the function then returns Nothing.
+        ''' Any exception is rethrown with the method name.
         ''' </summary>
         Public Function GetOcupacionByCierre(HotelCode As String, Gpo As String, Fhainicial As Date, FhaFinal As Date) As List(Of EntityObjects.CLS_dbOcupTCINFO)
             Dim oOcupDAL As New CLS_dbOcupTCDAL
             Try
                 Return oOcupDAL.GetOcupacionByCierre(HotelCode, Gpo, Fhainicial, FhaFinal)
             Catch ex As Exception
+                Throw New Exception(String.Format("CLS_dbOcupTCBAL.GetOcupacionByCierre: {0}", ex.Message))
             End Try
         End Function
 #End Region

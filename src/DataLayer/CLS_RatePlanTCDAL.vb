@@ -211,7 +211,7 @@ Namespace DataLayer
                             .DescriptionL = IIf(IsDBNull(dr("DescriptionL")), "", dr("DescriptionL"))
                             .DescriptionLText = IIf(IsDBNull(dr("DescriptionLText")), "", dr("DescriptionLText"))
                             .Estatus = IIf(IsDBNull(dr("Estatus")), 0, dr("Estatus"))
-                            .RateList = IIf(IsDBNull(dr("RateList")), 0, dr("RateList"))
+                            .RateList = IIf(IsDBNull(dr("RateList")), "", dr("RateList"))
                             .Sync = IIf(IsDBNull(dr("Sync")), 0, dr("Sync"))
                             .SyncStart = IIf(IsDBNull(dr("SyncStart")), Now, dr("SyncStart"))
                             .SyncEndd = IIf(IsDBNull(dr("SyncEndd")), Now, dr("SyncEndd"))

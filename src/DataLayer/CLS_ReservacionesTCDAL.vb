@@ -268,6 +268,7 @@ Public Class CLS_ReservacionesTCDAL
                 Obj.AgeQualifyingCode2 = If(data(i)("AgeQualifyingCode2") Is Nothing, "", data(i)("AgeQualifyingCode2").ToString)
                 Obj.Count2 = If(data(i)("Count2") Is Nothing, "", data(i)("Count2").ToString)
                 Obj.GuaranteeCode = If(data(i)("GuaranteeCode") Is Nothing, "", data(i)("GuaranteeCode").ToString)
+                Obj.GuaranteeType = If(data(i)("GuaranteeType") Is Nothing, "", data(i)("GuaranteeType").ToString)
                 Obj.CardType = If(data(i)("CardType") Is Nothing, "", data(i)("CardType").ToString)
                 Obj.CardCode = If(data(i)("CardCode") Is Nothing, "", data(i)("CardCode").ToString)
                 Obj.CardNumber = If(data(i)("CardNumber") Is Nothing, "", data(i)("CardNumber").ToString)

@@ -323,14 +323,15 @@ Public Class CLS_dbOcupTCDAL
 #Region "Guardar todo"
     Public Function MultiSave(ocuplist As List(Of CLS_dbOcupTCINFO), fechaIni As Date, fechafin As Date, HotelCode As String) As Boolean
         Try
-            ' The whole replacement is sent as one command text. The DELETE must come first so the
-            ' rows inserted after it are not removed again. An empty ocuplist still runs the
-            ' DELETE, which clears the range for that hotel.
+            ' The whole replacement is sent as one command text in one transaction, so a failing
+            ' INSERT undoes the DELETE too. The DELETE must come first so the rows inserted after it
+            ' are not removed again. An empty ocuplist still runs the DELETE, which clears the range
+            ' for that hotel.
             Dim TableName As String = eBOOK.DataLayer.Functions.GetHeaderTableName(CLS_dbOcupTCDAL.BookName, CONFIG.SystemConnectionString)
             Dim Insertar As String = String.Empty
 
             'Sentencia Delete 
-            Insertar &= "DELETE FROM " & TableName & " WHERE FECHA >= '" & fechaIni.ToString("yyyy-MM-dd") & "' AND FECHA <= '" & fechafin.ToString("yyyy-MM-dd") & "' AND HotelCode = '" & SqlText(HotelCode) & "'"
+            Insertar &= "SET XACT_ABORT ON BEGIN TRANSACTION DELETE FROM " & TableName & " WHERE FECHA >= '" & fechaIni.ToString("yyyy-MM-dd") & "' AND FECHA <= '" & fechafin.ToString("yyyy-MM-dd") & "' AND HotelCode = '" & SqlText(HotelCode) & "'"
 
             ' Each entry adds one INSERT to the same batch, so the batch grows with ocuplist.
             ' Numbers are sent as quoted text and converted by SQL Server to the column type.
@@ -342,7 +343,7 @@ Public Class CLS_dbOcupTCDAL
             ' The INSERTs do not supply NUM_DOC, so this step fills it from CVE_ENC. Lookups that
             ' require NUM_DOC > 0 depend on it to find the new rows. It touches every row in the
             ' table whose NUM_DOC is null, not only this hotel's.
-            Insertar &= " UPDATE " & TableName & " SET NUM_DOC = CVE_ENC WHERE NUM_DOC IS NULL "
+            Insertar &= " UPDATE " & TableName & " SET NUM_DOC = CVE_ENC WHERE NUM_DOC IS NULL COMMIT TRANSACTION"
 
             SqlHelper.ExecuteNonQuery(Insertar, CONFIG.SystemConnectionString)
             ' A failure never returns False. It is thrown, so True is the only value a caller can

@@ -5,7 +5,8 @@ Namespace My
 
     ''' <summary>
     ''' The module's settings (Settings.settings). HTNGEndpoint is the channel manager's address
-    ''' that every HTNG message is posted to.
+    ''' that every HTNG message is posted to; ServiceLogin and ServicePassword are the platform
+    ''' user the module's classes sign in with when no user is logged in.
     ''' </summary>
     <Global.System.Runtime.CompilerServices.CompilerGeneratedAttribute()>
     Partial Public NotInheritable Class MySettings
@@ -27,6 +28,28 @@ Namespace My
             End Get
             Set(ByVal value As String)
                 Me("HTNGEndpoint") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("LORVAVEX")>
+        Public Property ServiceLogin() As String
+            Get
+                Return CType(Me("ServiceLogin"), String)
+            End Get
+            Set(ByVal value As String)
+                Me("ServiceLogin") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("XXXX")>
+        Public Property ServicePassword() As String
+            Get
+                Return CType(Me("ServicePassword"), String)
+            End Get
+            Set(ByVal value As String)
+                Me("ServicePassword") = value
             End Set
         End Property
     End Class
