@@ -66,13 +66,13 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.DataLayer
                                    ConnectionString, Values(table, fields, ConnectionString)).Rows(0)(0)
         End Function
 
-        ''' <summary>Updates the header row whose NUM_DOC is Id; returns the rows affected.</summary>
         ''' <summary>The fields' values; "True"/"False" become 1/0 in yes/no (BOOLEAN) columns, as a bit column takes them.</summary>
         Private Function Values(table As String, fields As List(Of Common.DataLayer.CLS_FieldValues), cs As String) As Object()
             Dim bits = SqlHelper.Query("SELECT UPPER(name) FROM pragma_table_info(@p0) WHERE type = 'BOOLEAN'", cs, table).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString).ToList
             Return fields.Select(Function(f) If(bits.Contains(f.FieldName.ToUpperInvariant) AndAlso TypeOf f.Value Is String AndAlso Boolean.TryParse(f.Value, Nothing), CObj(If(CBool(f.Value), 1, 0)), f.Value)).ToArray
         End Function
 
+        ''' <summary>Updates the header row whose NUM_DOC is Id; returns the rows affected.</summary>
         Public Function UpdateinBook(BookName As String, Header As List(Of Common.DataLayer.CLS_FieldValues), Detail As Object, Id As Integer, ConnectionString As String) As Integer
             ConnectionString = Cs(ConnectionString)
             Dim table = GetHeaderTableName(BookName, ConnectionString)
