@@ -94,7 +94,6 @@ Namespace DataLayer
         ''' </summary>
         Public Function Insert(ByVal EntityObject As CLS_HotelTCInfo) As Integer
             Try
-                Dim res As Integer
                 If EntityObject IsNot Nothing Then
                     Dim lstEncabezado As New List(Of CLS_FieldValues)
                     With EntityObject
@@ -112,8 +111,7 @@ Namespace DataLayer
                         lstEncabezado.Add(New CLS_FieldValues("ConnStringFront", .ConnStringFront))
                     End With
                     ' The detail list is Nothing, so no detail rows are written with the header.
-                    res = eBOOK.DataLayer.Functions.InsertinBook(BookName, lstEncabezado, Nothing, CONFIG.SystemConnectionString)
-                    Return res
+                    Return eBOOK.DataLayer.Functions.InsertinBook(BookName, lstEncabezado, Nothing, CONFIG.SystemConnectionString)
                 End If
                 ' This is reached only when EntityObject is Nothing; it is thrown inside the Try,
                 ' so the caller sees it with the "CLS_HotelTCDAL.Insert:" prefix.
@@ -130,7 +128,6 @@ Namespace DataLayer
         ''' </summary>
         Public Function Update(ByVal EntityObject As CLS_HotelTCInfo) As Integer
             Try
-                Dim res As Integer
                 If EntityObject IsNot Nothing Then
                     With EntityObject
                         Dim lstEncabezado As New List(Of CLS_FieldValues)
@@ -150,9 +147,8 @@ Namespace DataLayer
                         lstEncabezado.Add(New CLS_FieldValues("ConnStringFront", .ConnStringFront))
                         ' Every field is sent on each update, so empty values on the object
                         ' overwrite whatever is stored.
-                        res = eBOOK.DataLayer.Functions.UpdateinBook(BookName, lstEncabezado, Nothing, EntityObject.Id, CONFIG.SystemConnectionString)
+                        Return eBOOK.DataLayer.Functions.UpdateinBook(BookName, lstEncabezado, Nothing, EntityObject.Id, CONFIG.SystemConnectionString)
                     End With
-                    Return res
                 End If
                 ' Reached only when EntityObject is Nothing; the Catch below adds the
                 ' "CLS_HotelTCDAL.Update:" prefix.
