@@ -216,16 +216,16 @@ Public Class CLS_EnhancementsTCDAL
     End Function
 
     ''' <summary>
-    ''' UniqueId is matched against ResId, not NUM_DOC.
+    ''' ResId is matched against the ResId column, not NUM_DOC.
     ''' </summary>
-    Public Function Delete(ByVal UniqueId As String) As Integer
+    Public Function Delete(ByVal ResId As String) As Integer
 
         Try
             Dim TableName As String = CoreFoundation.eBOOK.DataLayer.Functions.GetHeaderTableName(BookName, CONFIG.SystemConnectionString)
             ' Deactivates every active record of the reservation at once, not a single record, by
             ' making NUM_DOC negative (e.g. 57 becomes -57). The NUM_DOC > 0 guard keeps a second
             ' call from flipping rows back to positive; the call returns 0 when nothing is active.
-            Dim SQL As String = String.Format("UPDATE {0} SET NUM_DOC = NUM_DOC * -1 WHERE NUM_DOC > 0 AND ResId = '{1}'", TableName, If(UniqueId, "").Replace("'", "''"))
+            Dim SQL As String = String.Format("UPDATE {0} SET NUM_DOC = NUM_DOC * -1 WHERE NUM_DOC > 0 AND ResId = '{1}'", TableName, If(ResId, "").Replace("'", "''"))
             Return SqlHelper.ExecuteNonQuery(SQL, CONFIG.SystemConnectionString)
 
         Catch ex As Exception

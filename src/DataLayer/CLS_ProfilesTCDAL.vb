@@ -211,11 +211,11 @@ Namespace DataLayer
         ''' 0 filter makes a second call leave already-deleted rows untouched instead of flipping
         ''' them back to positive.
         ''' </summary>
-        Public Function Delete(ByVal UniqueId As String) As Integer
+        Public Function Delete(ByVal ResId As String) As Integer
             Try
                 Dim HeaderTable As String = eBOOK.DataLayer.Functions.GetHeaderTableName(BookName, PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
 
-                Return PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery(String.Format("UPDATE {0} SET NUM_DOC = NUM_DOC * -1 WHERE NUM_DOC > 0 AND ResId = '{1}'", HeaderTable, Replace(UniqueId, "'", "''")), PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+                Return PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery(String.Format("UPDATE {0} SET NUM_DOC = NUM_DOC * -1 WHERE NUM_DOC > 0 AND ResId = '{1}'", HeaderTable, Replace(ResId, "'", "''")), PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
             Catch ex As Exception
                 Dim msg As String = String.Format("CLS_ProfilesTCDAL.Delete: {0}", ex.Message)
                 Console.WriteLine(msg)
