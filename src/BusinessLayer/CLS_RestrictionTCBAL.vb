@@ -896,43 +896,43 @@ Public Class CLS_RestrictionTCBAL
                 field.Save()
             End If
 
-            Dim businessMsgIdtc As New CLS_MessageContentCodeTCBAL
+            Dim businessMsgContent As New CLS_MessageContentCodeTCBAL
             FieldCol = eBook.BusinessLayer.CLS_Template_Fields.FindBy(New eBook.BusinessLayer.CLS_Template_Fields With {.FieldName = "MessageContentCode", .SectionType = "E"c, .TemplateId = LibroInfo.TemplateId})
             If Not FieldCol Is Nothing AndAlso FieldCol.Count > 0 Then
                 Dim field = FieldCol(0)
-                field.HelpId = businessMsgIdtc.GetHelpId
+                field.HelpId = businessMsgContent.GetHelpId
                 field.Save()
             End If
 
-            Dim business2 As New CLS_RatePlanTCBAL
+            Dim businessRatePlan As New CLS_RatePlanTCBAL
             FieldCol = eBook.BusinessLayer.CLS_Template_Fields.FindBy(New eBook.BusinessLayer.CLS_Template_Fields With {.FieldName = "RatePlanCode", .SectionType = "E"c, .TemplateId = LibroInfo.TemplateId})
             If Not FieldCol Is Nothing AndAlso FieldCol.Count > 0 Then
                 Dim field = FieldCol(0)
-                field.HelpId = business2.GetHelpId
+                field.HelpId = businessRatePlan.GetHelpId
                 field.Save()
             End If
 
-            Dim business3 As New CLS_InvTypeCodeTCBAL
+            Dim businessInvType As New CLS_InvTypeCodeTCBAL
             FieldCol = eBook.BusinessLayer.CLS_Template_Fields.FindBy(New eBook.BusinessLayer.CLS_Template_Fields With {.FieldName = "InvTypeCode", .SectionType = "E"c, .TemplateId = LibroInfo.TemplateId})
             If Not FieldCol Is Nothing AndAlso FieldCol.Count > 0 Then
                 Dim field = FieldCol(0)
-                field.HelpId = business3.GetHelpId
+                field.HelpId = businessInvType.GetHelpId
                 field.Save()
             End If
 
-            Dim busTytyp As New CLS_RestrictionTypeTCBAL
+            Dim businessRestType As New CLS_RestrictionTypeTCBAL
             FieldCol = eBook.BusinessLayer.CLS_Template_Fields.FindBy(New eBook.BusinessLayer.CLS_Template_Fields With {.FieldName = BookName, .SectionType = "E"c, .TemplateId = LibroInfo.TemplateId})
             If Not FieldCol Is Nothing AndAlso FieldCol.Count > 0 Then
                 Dim field = FieldCol(0)
-                field.HelpId = busTytyp.GetHelpId
+                field.HelpId = businessRestType.GetHelpId
                 field.Save()
             End If
 
-            Dim busstsch As New CLS_RestrictionStatusTCBAL
+            Dim businessRestStatus As New CLS_RestrictionStatusTCBAL
             FieldCol = eBook.BusinessLayer.CLS_Template_Fields.FindBy(New eBook.BusinessLayer.CLS_Template_Fields With {.FieldName = "Status", .SectionType = "E"c, .TemplateId = LibroInfo.TemplateId})
             If Not FieldCol Is Nothing AndAlso FieldCol.Count > 0 Then
                 Dim field = FieldCol(0)
-                field.HelpId = busstsch.GetHelpId
+                field.HelpId = businessRestStatus.GetHelpId
                 field.Save()
             End If
         Catch ex As Exception
