@@ -948,18 +948,18 @@ Public Class CLS_RestrictionTCBAL
     Public Function SetRestrictions(ByVal HotelCode As String, FhaInicial As Date, FhaFinal As Date, ByVal ServiceWindows As Boolean) As Boolean
         Dim objOccup As New CLS_dbOcupTCBAL
         Try
-            Dim FhaInicial2 As Date = DateAdd(DateInterval.Day, 30, FhaInicial)
-            Dim FhaInicialMas As Date = FhaInicial
-            While (FhaInicial2 < FhaFinal)
-                objOccup.SetOcupacion(HotelCode, FhaInicial, FhaInicial2, ServiceWindows)
-                FhaInicial = DateAdd(DateInterval.Day, 1, FhaInicial2)
-                FhaInicial2 = DateAdd(DateInterval.Day, 30, FhaInicial)
+            Dim FhaFinalBloque As Date = DateAdd(DateInterval.Day, 30, FhaInicial)
+            Dim FhaInicialOriginal As Date = FhaInicial
+            While (FhaFinalBloque < FhaFinal)
+                objOccup.SetOcupacion(HotelCode, FhaInicial, FhaFinalBloque, ServiceWindows)
+                FhaInicial = DateAdd(DateInterval.Day, 1, FhaFinalBloque)
+                FhaFinalBloque = DateAdd(DateInterval.Day, 30, FhaInicial)
             End While
             'Obtener las Ocupaciones.
             objOccup.SetOcupacion(HotelCode, FhaInicial, FhaFinal, ServiceWindows)
             ' The loop advanced FhaInicial, so the original start is restored before restrictions
             ' are built.
-            FhaInicial = FhaInicialMas
+            FhaInicial = FhaInicialOriginal
             'Mandar las restricciones
             Dim inv As New BusinessLayer.CLS_InvTypeCodeTCBAL
             Dim listInv = inv.GetEntityObjectByHotelCode(HotelCode)
@@ -989,7 +989,7 @@ Public Class CLS_RestrictionTCBAL
 
                 Dim listOccup = objOccup.GetOcupacionByCierre(HotelCode, invRecord.Clave, FhaInicial, FhaFinal)
                 For Each occupc In listOccup
-                    Dim objrest2 As New CLS_RestrictionTCBAL
+                    Dim objrestCer As New CLS_RestrictionTCBAL
                     Dim restInfoCer As New EntityObjects.CLS_RestrictionTCINFO
                     restInfoCer.HotelCode = HotelCode
                     restInfoCer.InvTypeCode = invRecord.Clave
@@ -1006,7 +1006,7 @@ Public Class CLS_RestrictionTCBAL
                     restInfoCer.Restriction = "Master"
                     restInfoCer.Status = "Close"
                     restInfoCer.Estatus = 1
-                    objrest2.Save(restInfoCer)
+                    objrestCer.Save(restInfoCer)
                 Next
 
             Next
