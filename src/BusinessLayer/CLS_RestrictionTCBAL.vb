@@ -744,11 +744,11 @@ Public Class CLS_RestrictionTCBAL
             ' at least one more MsgId row.
             Dim resid = New CLS_MsgIdTCBAL().Save(New EntityObjects.CLS_MsgIdTCINFO With {.Id = 0, .Origen = BookName})
             If obj.Restriction.Trim = "Boxed" Then
-                Dim resida = New CLS_MsgIdTCBAL().Save(New EntityObjects.CLS_MsgIdTCINFO With {.Id = 0, .Origen = BookName})
+                Dim residArrival = New CLS_MsgIdTCBAL().Save(New EntityObjects.CLS_MsgIdTCINFO With {.Id = 0, .Origen = BookName})
                 ' "Boxed" is sent as two AvailStatusMessage blocks built from the same filled
                 ' template. The first carries Departure and UniqueID resid, the second Arrival and
-                ' its own id resida.
-                RestMsg = RestMsg.Replace("@Restriction", "Departure").Replace("@UniqueID", resid) & RestMsg.Replace("@Restriction", "Arrival").Replace("@UniqueID", resida)
+                ' its own id residArrival.
+                RestMsg = RestMsg.Replace("@Restriction", "Departure").Replace("@UniqueID", resid) & RestMsg.Replace("@Restriction", "Arrival").Replace("@UniqueID", residArrival)
             Else
                 RestMsg = RestMsg.Replace("@Restriction", Security.SecurityElement.Escape(obj.Restriction))
                 RestMsg = RestMsg.Replace("@UniqueID", resid)
