@@ -779,8 +779,7 @@ Public Class CLS_RestrictionTCBAL
 
             Using response As System.Net.HttpWebResponse = CType(myRequest.GetResponse(), System.Net.HttpWebResponse)
 
-                Dim streamDatos As IO.Stream = response.GetResponseStream()
-                Dim reader As New IO.StreamReader(streamDatos)
+                Dim reader As New IO.StreamReader(response.GetResponseStream())
                 Dim StrVuelta As String = reader.ReadToEnd()
                 reader.Close()
                 ' The record is saved with Estatus 0 and Sync 0 once the channel has answered.
