@@ -686,12 +686,11 @@ Public Class CLS_LOSTCBAL
         Dim Result As Integer = 0
         Try
             If EntityObject IsNot Nothing Then
-                Dim entObj As CLS_LOSTCINFO = EntityObject
                 If EntityObject.Id = 0 Then
                     Result = m_EntityObjectDAL.Insert(EntityObject)
                 Else
                     m_EntityObjectDAL.Update(EntityObject)
-                    Result = entObj.Id
+                    Result = EntityObject.Id
                 End If
                 Return Result
             Else
