@@ -599,22 +599,22 @@ Public Class CLS_LOSTCBAL
         request_content = request_content.Replace("@UniqueID", IdMessage)
         request_content = request_content.Replace("@Start", obj.Start.ToString("yyyy-MM-dd"))
         request_content = request_content.Replace("@End", obj.Endd.ToString("yyyy-MM-dd"))
-        Dim RatePlanCode As String = String.Empty
+        Dim codes As String = String.Empty
         ' The content code decides which attribute text replaces "@RatePlanCode". For example,
         ' code "3" with RatePlanCode BAR and InvTypeCode DBL gives: RatePlanCode="BAR"
         ' InvTypeCode="DBL". Code "6", and any code not listed here, leaves the placeholder empty.
         ' Matching is exact string comparison, so " 3" or "03" fall into the empty case.
         Select Case obj.MessageContentCode
             Case "2"
-                RatePlanCode = $"RatePlanCode=""{Security.SecurityElement.Escape(obj.RatePlanCode)}"""
+                codes = $"RatePlanCode=""{Security.SecurityElement.Escape(obj.RatePlanCode)}"""
             Case "6"
-                RatePlanCode = ""
+                codes = ""
             Case "1"
-                RatePlanCode = $"InvTypeCode=""{Security.SecurityElement.Escape(obj.InvTypeCode)}"""
+                codes = $"InvTypeCode=""{Security.SecurityElement.Escape(obj.InvTypeCode)}"""
             Case "3"
-                RatePlanCode = $"RatePlanCode=""{Security.SecurityElement.Escape(obj.RatePlanCode)}"" InvTypeCode=""{Security.SecurityElement.Escape(obj.InvTypeCode)}"""
+                codes = $"RatePlanCode=""{Security.SecurityElement.Escape(obj.RatePlanCode)}"" InvTypeCode=""{Security.SecurityElement.Escape(obj.InvTypeCode)}"""
         End Select
-        request_content = request_content.Replace("@RatePlanCode", RatePlanCode)
+        request_content = request_content.Replace("@RatePlanCode", codes)
         ' Each day flag is written as "1" or "0". The template is expected to carry "@Mon" through
         ' "@Sun" exactly as spelled here, including "@Weds" and "@Thur".
         request_content = request_content.Replace("@Mon", IIf(obj.Mon, "1", "0"))
