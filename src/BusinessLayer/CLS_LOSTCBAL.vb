@@ -743,53 +743,53 @@ Public Class CLS_LOSTCBAL
         Dim BookInfo As CLS_BookInfo = (New CLS_Book).GetBook(BookName)
         Try
             'HotelCode
-            Dim HotelCode = New CLS_HotelTCBAL
+            Dim HotelBal = New CLS_HotelTCBAL
             ' Only the first matching template field gets a help id. If a field name is not found,
             ' that field is skipped without an error.
-            Dim St = CLS_Template_Fields.FindBy(New CLS_Template_Fields() With {.FieldName = "HotelCode", .SectionType = "E"c, .ActualizaChecka = True, .TemplateId = BookInfo.TemplateId})
-            If St IsNot Nothing AndAlso St.Count > 0 Then
-                With St.Item(0)
-                    .HelpId = HotelCode.GetHelpId
+            Dim HotelFields = CLS_Template_Fields.FindBy(New CLS_Template_Fields() With {.FieldName = "HotelCode", .SectionType = "E"c, .ActualizaChecka = True, .TemplateId = BookInfo.TemplateId})
+            If HotelFields IsNot Nothing AndAlso HotelFields.Count > 0 Then
+                With HotelFields.Item(0)
+                    .HelpId = HotelBal.GetHelpId
                     .Save()
                 End With
             End If
 
             'MessageContentCode
-            Dim MCC = New CLS_MessageContentCodeTCBAL
-            Dim spj = CLS_Template_Fields.FindBy(New CLS_Template_Fields() With {.FieldName = "MessageContentCode", .SectionType = "E"c, .ActualizaChecka = True, .TemplateId = BookInfo.TemplateId})
-            If spj IsNot Nothing AndAlso spj.Count > 0 Then
-                With spj.Item(0)
-                    .HelpId = MCC.GetHelpId
+            Dim MCCBal = New CLS_MessageContentCodeTCBAL
+            Dim MCCFields = CLS_Template_Fields.FindBy(New CLS_Template_Fields() With {.FieldName = "MessageContentCode", .SectionType = "E"c, .ActualizaChecka = True, .TemplateId = BookInfo.TemplateId})
+            If MCCFields IsNot Nothing AndAlso MCCFields.Count > 0 Then
+                With MCCFields.Item(0)
+                    .HelpId = MCCBal.GetHelpId
                     .Save()
                 End With
             End If
 
             'RatePlanCode
-            Dim RatePlanCode = New CLS_RatePlanTCBAL
-            Dim RPC = CLS_Template_Fields.FindBy(New CLS_Template_Fields() With {.FieldName = "RatePlanCode", .SectionType = "E"c, .ActualizaChecka = True, .TemplateId = BookInfo.TemplateId})
-            If RPC IsNot Nothing AndAlso RPC.Count > 0 Then
-                With RPC.Item(0)
-                    .HelpId = RatePlanCode.GetHelpId
+            Dim RatePlanBal = New CLS_RatePlanTCBAL
+            Dim RatePlanFields = CLS_Template_Fields.FindBy(New CLS_Template_Fields() With {.FieldName = "RatePlanCode", .SectionType = "E"c, .ActualizaChecka = True, .TemplateId = BookInfo.TemplateId})
+            If RatePlanFields IsNot Nothing AndAlso RatePlanFields.Count > 0 Then
+                With RatePlanFields.Item(0)
+                    .HelpId = RatePlanBal.GetHelpId
                     .Save()
                 End With
             End If
 
             'MinMaxMessageType
-            Dim MinMax = New CLS_MinMaxTCBAL
-            Dim Min_Max = CLS_Template_Fields.FindBy(New CLS_Template_Fields() With {.FieldName = "MinMaxMessageType", .SectionType = "E"c, .ActualizaChecka = True, .TemplateId = BookInfo.TemplateId})
-            If Min_Max IsNot Nothing AndAlso Min_Max.Count > 0 Then
-                With Min_Max.Item(0)
-                    .HelpId = MinMax.GetHelpId
+            Dim MinMaxBal = New CLS_MinMaxTCBAL
+            Dim MinMaxFields = CLS_Template_Fields.FindBy(New CLS_Template_Fields() With {.FieldName = "MinMaxMessageType", .SectionType = "E"c, .ActualizaChecka = True, .TemplateId = BookInfo.TemplateId})
+            If MinMaxFields IsNot Nothing AndAlso MinMaxFields.Count > 0 Then
+                With MinMaxFields.Item(0)
+                    .HelpId = MinMaxBal.GetHelpId
                     .Save()
                 End With
             End If
 
             'InvTypeCode
-            Dim InvTypeCode = New CLS_InvTypeCodeTCBAL
-            Dim ITC = CLS_Template_Fields.FindBy(New CLS_Template_Fields() With {.FieldName = "InvTypeCode", .SectionType = "E"c, .ActualizaChecka = True, .TemplateId = BookInfo.TemplateId})
-            If ITC IsNot Nothing AndAlso ITC.Count > 0 Then
-                With ITC.Item(0)
-                    .HelpId = InvTypeCode.GetHelpId
+            Dim InvTypeBal = New CLS_InvTypeCodeTCBAL
+            Dim InvTypeFields = CLS_Template_Fields.FindBy(New CLS_Template_Fields() With {.FieldName = "InvTypeCode", .SectionType = "E"c, .ActualizaChecka = True, .TemplateId = BookInfo.TemplateId})
+            If InvTypeFields IsNot Nothing AndAlso InvTypeFields.Count > 0 Then
+                With InvTypeFields.Item(0)
+                    .HelpId = InvTypeBal.GetHelpId
                     .Save()
                 End With
             End If
