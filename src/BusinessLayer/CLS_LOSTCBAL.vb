@@ -557,9 +557,8 @@ Public Class CLS_LOSTCBAL
         End Try
     End Function
     Public Function ResponseInterfase(obj As CLS_LOSTCINFO, ServiceWindows As Boolean) As String
-        ' This setting is process-wide, so it
-        ' also changes every later outbound connection in the same application, not just this
-        ' request.
+        ' This setting is process-wide, so it also changes every later outbound connection in the
+        ' same application, not just this request.
         System.Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
         'Configuro la petición
         Dim request As Net.WebRequest = Net.WebRequest.Create(My.Settings.HTNGEndpoint)
