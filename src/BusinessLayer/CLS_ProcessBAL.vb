@@ -835,45 +835,25 @@ Namespace BusinessLayer
                 Await BackEnd.LoginAsync(configi.idprojectapi, configi.userapi, utilities.Decodifica_(configi.passapi))
 
 
-                Dim dataRow = Await BackEnd.GetReportsAsync("nombre = 'GetInventarioPendiente'")
+                Dim rep_inventarios = Await BackEnd.GetReportsAsync("nombre = 'GetInventarioPendiente'")
 
-                Dim rep_inventarios = dataRow
+                Dim rep_hotelinfo = Await BackEnd.GetReportsAsync("nombre = 'GetHotelInfo'")
 
-                dataRow = Await BackEnd.GetReportsAsync("nombre = 'GetHotelInfo'")
+                Dim rep_reservaciones = Await BackEnd.GetReportsAsync("nombre = 'GetReservasPendientes'")
 
-                Dim rep_hotelinfo = dataRow
+                Dim rep_profiles = Await BackEnd.GetReportsAsync("nombre = 'GetProfileF4'")
 
-                dataRow = Await BackEnd.GetReportsAsync("nombre = 'GetReservasPendientes'")
+                Dim rep_Inventario = Await BackEnd.GetReportsAsync("nombre = 'InventarioGetLastEntity'")
 
-                Dim rep_reservaciones = dataRow
+                Dim rep_Msg = Await BackEnd.GetBooksAsync("desc_doc like 'MsgId'")
 
-                dataRow = Await BackEnd.GetReportsAsync("nombre = 'GetProfileF4'")
+                Dim rep_InvTypeCode = Await BackEnd.GetBooksAsync("desc_doc like 'InvTypeCode'")
 
-                Dim rep_profiles = dataRow
+                Dim rep_Reservation = Await BackEnd.GetBooksAsync("desc_doc like 'Reservaciones'")
 
-                dataRow = Await BackEnd.GetReportsAsync("nombre = 'InventarioGetLastEntity'")
+                Dim rep_InventariosBook = Await BackEnd.GetBooksAsync("desc_doc like 'Inventario'")
 
-                Dim rep_Inventario = dataRow
-
-                dataRow = Await BackEnd.GetBooksAsync("desc_doc like 'MsgId'")
-
-                Dim rep_Msg = dataRow
-
-                dataRow = Await BackEnd.GetBooksAsync("desc_doc like 'InvTypeCode'")
-
-                Dim rep_InvTpyeCode = dataRow
-
-                dataRow = Await BackEnd.GetBooksAsync("desc_doc like 'Reservaciones'")
-
-                Dim rep_Resevation = dataRow
-
-                dataRow = Await BackEnd.GetBooksAsync("desc_doc like 'Inventario'")
-
-                Dim rep_InventariosBook = dataRow
-
-                dataRow = Await BackEnd.GetBooksAsync("desc_doc like 'RatePlan'")
-
-                Dim rep_RatePlan = dataRow
+                Dim rep_RatePlan = Await BackEnd.GetBooksAsync("desc_doc like 'RatePlan'")
 
 
                 ' Only these two lookups are checked. If either is Nothing, the loop never starts
@@ -887,8 +867,8 @@ Namespace BusinessLayer
                     IdGetProfileF4 = rep_profiles(0)("id").ToString()
                     IdInventarioGetLastEntity = rep_Inventario(0)("id").ToString()
                     IdBookMsg = rep_Msg(0)("cve_bloq").ToString()
-                    IdBookInvType = rep_InvTpyeCode(0)("cve_bloq").ToString()
-                    IdBookReservaciones = rep_Resevation(0)("cve_bloq").ToString()
+                    IdBookInvType = rep_InvTypeCode(0)("cve_bloq").ToString()
+                    IdBookReservaciones = rep_Reservation(0)("cve_bloq").ToString()
                     IdBookInventario = rep_InventariosBook(0)("cve_bloq").ToString()
                     idBookRatePlan = rep_RatePlan(0)("cve_bloq").ToString()
 
