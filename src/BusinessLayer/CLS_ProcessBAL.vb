@@ -111,12 +111,12 @@ Namespace BusinessLayer
                     ' The reply is read by position, and characters 15 to 23 hold the reservation
                     ' number. A reply shorter than 24 characters, or a slice that is not a number,
                     ' throws here, and the outer handler ends the whole pass.
-                    Dim Response2 As Integer = Response.Substring(15, 9).Trim
-                    If Response2 > 0 Then
+                    Dim NumReserva As Integer = Response.Substring(15, 9).Trim
+                    If NumReserva > 0 Then
                         ' Cancellations keep their existing IdPMS; only other statuses take the
                         ' returned number.
                         If item.Estatus <> 3 Then
-                            item.IdPMS = Response2
+                            item.IdPMS = NumReserva
                         End If
 
                         TPV.Save(item)
@@ -166,7 +166,7 @@ Namespace BusinessLayer
 
                         INVBal.Save(INVInfo)
 
-                    ElseIf Response2 = 0 AndAlso Response.Substring(9, 5).Trim = "-20" Then
+                    ElseIf NumReserva = 0 AndAlso Response.Substring(9, 5).Trim = "-20" Then
                         'No existe la reservacion
                         item.Estatus = 0
                         TPV.SetEstatus(item.Id, item.Estatus)
@@ -477,14 +477,14 @@ Namespace BusinessLayer
                             ' is looked up by numregstrda. If a row is found, its numresda and Id
                             ' are copied and version 2 makes the save edit that row instead of
                             ' creating another.
-                            Dim bo6 As New FrontCore.BusinessLayer.CLS_DB_DATOS_BAL
-                            bo6.ConnectionString = BO.ConnectionString
-                            Dim i6 As New FrontCore.EntityObjects.CLS_DB_DATOS_Info
-                            i6.numregstrda = ResInfo.numregstrda
-                            Dim l6 As List(Of FrontCore.EntityObjects.CLS_DB_DATOS_Info) = bo6.FindBy(i6, Nothing)
-                            If l6.Count > 0 Then
-                                ResInfo.numresda = l6(0).numresda
-                                ResInfo.Id = l6(0).Id
+                            Dim BORegistro As New FrontCore.BusinessLayer.CLS_DB_DATOS_BAL
+                            BORegistro.ConnectionString = BO.ConnectionString
+                            Dim RegistroInfo As New FrontCore.EntityObjects.CLS_DB_DATOS_Info
+                            RegistroInfo.numregstrda = ResInfo.numregstrda
+                            Dim Registros As List(Of FrontCore.EntityObjects.CLS_DB_DATOS_Info) = BORegistro.FindBy(RegistroInfo, Nothing)
+                            If Registros.Count > 0 Then
+                                ResInfo.numresda = Registros(0).numresda
+                                ResInfo.Id = Registros(0).Id
                                 NumVersion = 2
                             End If
                         End If
@@ -516,10 +516,10 @@ Namespace BusinessLayer
                     ' colon, so "Reservación Generada: 12345 x" gives 12345. Text with no colon,
                     ' or a word that is not a number, throws and ends the pass through the outer
                     ' handler.
-                    Dim numbers() As String = Resultado.Split(":")
-                    Dim strings() As String = numbers(1).Trim().Split(" ")
-                    If numbers IsNot Nothing And numbers.Count > 0 Then
-                        NumReserva = strings(0).Trim()
+                    Dim parts() As String = Resultado.Split(":")
+                    Dim words() As String = parts(1).Trim().Split(" ")
+                    If parts IsNot Nothing And parts.Count > 0 Then
+                        NumReserva = words(0).Trim()
                     End If
 
                     If NumReserva > 0 Then
