@@ -729,7 +729,7 @@ Namespace BusinessLayer
 
                             ' One MsgId row with Origen "InvH" is created for each inventory row,
                             ' and its result is passed on as InsertReg.
-                            Dim SaveRow = Await BackEnd.CreateRowAsync(IdBookMsg, New List(Of Hashtable) From {
+                            InsertReg = Await BackEnd.CreateRowAsync(IdBookMsg, New List(Of Hashtable) From {
                                         New Hashtable From {
                                             {"field", "Origen"},
                                             {"value", "InvH"},
@@ -738,7 +738,6 @@ Namespace BusinessLayer
                                         }
                                     }, New List(Of Hashtable)
                                     )
-                            InsertReg = SaveRow
                             MOD_Interfase.SetNewMensaje("5" & INFOTIPOList(contador).ToString(), ServiceWindows)
 
                             inventInfo.HotelCode = INFOTIPOList(contador)("HOTELCODE").ToString()
@@ -768,7 +767,6 @@ Namespace BusinessLayer
                         ' Rows without INVTYPECODE still get Estatus 0 here, even though they were
                         ' not sent.
                         If FrontMinetra Then
-                            Dim IdReportUpdate = IdBookInventario
                             Dim paramsUpd As New List(Of Hashtable) From {
                                 New Hashtable From {
                                     {"field", "Estatus"},
@@ -781,7 +779,7 @@ Namespace BusinessLayer
 
                             MOD_Interfase.SetNewMensaje("10", ServiceWindows)
 
-                            Dim resrpt = Await BackEnd.UpdateRowAsync(IdReportUpdate, inventInfo.Id, paramsUpd, fieldsRpt)
+                            Dim resrpt = Await BackEnd.UpdateRowAsync(IdBookInventario, inventInfo.Id, paramsUpd, fieldsRpt)
 
                             MOD_Interfase.SetNewMensaje("11", ServiceWindows)
                         End If
