@@ -430,15 +430,15 @@ Namespace BusinessLayer
             System.Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
             Dim request As System.Net.WebRequest = System.Net.WebRequest.Create(My.Settings.HTNGEndpoint)
 
-            Dim oHotelDAL As New CLS_HotelTCBAL
-            Dim oHoteInfo As New CLS_HotelTCInfo
+            Dim oHotelBAL As New CLS_HotelTCBAL
+            Dim oHotelInfo As New CLS_HotelTCInfo
             Dim Cadena As String
             Dim MessageID As Integer
 
 
             Try
-                oHoteInfo.HotelCode = obj.HotelCode
-                oHoteInfo = oHotelDAL.GetEntityObject(oHoteInfo)
+                oHotelInfo.HotelCode = obj.HotelCode
+                oHotelInfo = oHotelBAL.GetEntityObject(oHotelInfo)
 
                 Dim _msgId As New CLS_MsgIdTCBAL
                 ' One "InvH" id serves as both MessageID and EchoToken for the whole message. Each
@@ -451,8 +451,8 @@ Namespace BusinessLayer
                 Cadena = My.Resources.Pmsconnect_HTNG2011B_Inventory
                 Cadena = Cadena.Replace("@MessageID", MessageID)
                 ' Text from the records is escaped, so markup characters such as & or < stay data.
-                Cadena = Cadena.Replace("@Username", Security.SecurityElement.Escape(oHoteInfo.UserName))
-                Cadena = Cadena.Replace("@Password", Security.SecurityElement.Escape(oHoteInfo.Password))
+                Cadena = Cadena.Replace("@Username", Security.SecurityElement.Escape(oHotelInfo.UserName))
+                Cadena = Cadena.Replace("@Password", Security.SecurityElement.Escape(oHotelInfo.Password))
                 Cadena = Cadena.Replace("@HotelCode", Security.SecurityElement.Escape(obj.HotelCode))
                 Cadena = Cadena.Replace("@EchoToken", MessageID)
                 ' This is local time with no zone offset, in the form yyyy-MM-ddTHH:mm:ss, from one
@@ -467,18 +467,17 @@ Namespace BusinessLayer
                 Dim Inventory As String = String.Empty
 
                 'Actualizamos lo valores del tipo codigo inventario
-                Dim oInvtDAL As New CLS_InvTypeCodeTCBAL
-                Dim bActualizaGrupoHab As Boolean = oInvtDAL.InvTypeCodeExists(obj.HotelCode, obj.InvTypeCode)
-                If Not bActualizaGrupoHab Then
+                Dim oInvtBAL As New CLS_InvTypeCodeTCBAL
+                If Not oInvtBAL.InvTypeCodeExists(obj.HotelCode, obj.InvTypeCode) Then
                     ' If the room type is not registered for the hotel, the hotel's DefaultRoom is
                     ' used instead. This changes obj in place, so the substituted code is also
                     ' what Save writes back.
-                    obj.InvTypeCode = oHoteInfo.DefaultRoom
+                    obj.InvTypeCode = oHotelInfo.DefaultRoom
                 End If
 
-                Dim ocupDAL As New CLS_dbOcupTCBAL
-                ocupDAL.FrontMinetra = Me.FrontMinetra
-                Dim oList As List(Of CLS_dbOcupTCINFO) = ocupDAL.GetOcupacionByGpoHab(obj.HotelCode, obj.InvTypeCode, obj.Start, obj.Endd, ServiceWindows)
+                Dim ocupBAL As New CLS_dbOcupTCBAL
+                ocupBAL.FrontMinetra = Me.FrontMinetra
+                Dim oList As List(Of CLS_dbOcupTCINFO) = ocupBAL.GetOcupacionByGpoHab(obj.HotelCode, obj.InvTypeCode, obj.Start, obj.Endd, ServiceWindows)
                 ' With no occupancy rows, nothing is posted and "" is returned. The request is
                 ' still marked with Estatus 0 unless FrontMinetra is set.
                 If oList.Count > 0 Then
@@ -727,15 +726,15 @@ Namespace BusinessLayer
 
                 Dim Inventory As String = String.Empty
 
-                Dim ocupDAL As New CLS_dbOcupTCBAL
-                ocupDAL.FrontMinetra = Me.FrontMinetra
+                Dim ocupBAL As New CLS_dbOcupTCBAL
+                ocupBAL.FrontMinetra = Me.FrontMinetra
                 Dim oList As New List(Of CLS_dbOcupTCINFO)
                 ' Front calls read occupancy through the back-end query, which takes the hotel
                 ' object. All other calls read it by hotel code.
-                If ocupDAL.FrontMinetra Then
-                    oList = ocupDAL.GetOcupacionByGpoHab_BakEnd(HotelInfo, obj.InvTypeCode, obj.Start, obj.Endd, ServiceWindows)
+                If ocupBAL.FrontMinetra Then
+                    oList = ocupBAL.GetOcupacionByGpoHab_BakEnd(HotelInfo, obj.InvTypeCode, obj.Start, obj.Endd, ServiceWindows)
                 Else
-                    oList = ocupDAL.GetOcupacionByGpoHab(obj.HotelCode, obj.InvTypeCode, obj.Start, obj.Endd, ServiceWindows)
+                    oList = ocupBAL.GetOcupacionByGpoHab(obj.HotelCode, obj.InvTypeCode, obj.Start, obj.Endd, ServiceWindows)
                 End If
 
                 If oList.Count > 0 Then
