@@ -97,7 +97,7 @@ Namespace DataLayer
         ' Uses the same pending rule as GetInventarioPendiente, narrowed to one MultiId group.
         Dim dt = SqlHelper.ExecuteDatatable(String.Format("Select * from {0} where NUM_DOC > 0 AND MultiId = '{1}' AND Estatus > 0", HeaderTable, MultiId), CONFIG.SystemConnectionString)
 
-        Dim item As New List(Of CLS_InventarioTCINFO)
+        Dim items As New List(Of CLS_InventarioTCINFO)
         If Not dt Is Nothing AndAlso dt.Rows.Count > 0 Then
           For Each row As DataRow In dt.Rows
             Dim data As New CLS_InventarioTCINFO()
@@ -114,10 +114,10 @@ Namespace DataLayer
             data.Estatus = IIf(IsDBNull(row.Item("Estatus")), "", row.Item("Estatus"))
             data.MultiId = IIf(IsDBNull(row.Item("MultiId")), "", row.Item("MultiId"))
 
-            item.Add(data)
+            items.Add(data)
           Next
         End If
-        Return item
+        Return items
       Catch ex As Exception
         Dim msg As String = String.Format("CLS_InventarioTCDAL.GetMultiInvt: {0}", ex.Message)
         Console.WriteLine(msg)
@@ -136,7 +136,7 @@ Namespace DataLayer
         ' document number.
         Dim dt = SqlHelper.ExecuteDatatable(String.Format("Select * from {0} where NUM_DOC > 0 AND Estatus > 0 {1}", HeaderTable, strHC), CONFIG.SystemConnectionString)
 
-        Dim item As New List(Of CLS_InventarioTCINFO)
+        Dim items As New List(Of CLS_InventarioTCINFO)
         If Not dt Is Nothing AndAlso dt.Rows.Count > 0 Then
           For Each row As DataRow In dt.Rows
             Dim data As New CLS_InventarioTCINFO()
@@ -153,10 +153,10 @@ Namespace DataLayer
             data.Estatus = IIf(IsDBNull(row.Item("Estatus")), "", row.Item("Estatus"))
             data.MultiId = IIf(IsDBNull(row.Item("MultiId")), "", row.Item("MultiId"))
 
-            item.Add(data)
+            items.Add(data)
           Next
         End If
-        Return item
+        Return items
       Catch ex As Exception
         Dim msg As String = String.Format("CLS_InventarioTCDAL.GetInventarioPendiente: {0}", ex.Message)
         Console.WriteLine(msg)
