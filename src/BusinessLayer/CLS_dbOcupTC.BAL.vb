@@ -67,14 +67,14 @@ Namespace BusinessLayer
             Dim lc As New CLS_Template_Field_Collection
             Dim lf As New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
             Dim margen_y As Double = 5
-            Dim margen_x As Double = 20
+            Dim delta_y As Double = 20
             Dim tabIndex As Double = 0
             Dim SubtabIndex As Double = 5
 
             ' Each field sits 20 units below the previous one, and its tab index grows by 5. Fecha
             ' is at Y 25 with tab 5, Hab at Y 45 with tab 10, and the twelfth field, HotelCode, at
             ' Y 245 with tab 60. Inserting a field shifts every later one.
-            margen_y = margen_y + margen_x
+            margen_y = margen_y + delta_y
             tabIndex = tabIndex + SubtabIndex
             'BaseField =1 --> Encabezado
             lf = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
@@ -97,7 +97,7 @@ Namespace BusinessLayer
             lf.ActualizaChecka = True
             lc.Add(lf)
 
-            margen_y = margen_y + margen_x
+            margen_y = margen_y + delta_y
             tabIndex = tabIndex + SubtabIndex
             'BaseField =1 --> Encabezado
             lf = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
@@ -117,7 +117,7 @@ Namespace BusinessLayer
             lf.ActualizaChecka = True
             lc.Add(lf)
 
-            margen_y = margen_y + margen_x
+            margen_y = margen_y + delta_y
             tabIndex = tabIndex + SubtabIndex
             'BaseField =1 --> Encabezado
             lf = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
@@ -137,7 +137,7 @@ Namespace BusinessLayer
             lf.ActualizaChecka = True
             lc.Add(lf)
 
-            margen_y = margen_y + margen_x
+            margen_y = margen_y + delta_y
             tabIndex = tabIndex + SubtabIndex
             'BaseField =1 --> Encabezado
             lf = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
@@ -160,7 +160,7 @@ Namespace BusinessLayer
             lf.Letter = "A"
             lc.Add(lf)
 
-            margen_y = margen_y + margen_x
+            margen_y = margen_y + delta_y
             tabIndex = tabIndex + SubtabIndex
             lf = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
             lf.Coord_X = 5
@@ -180,7 +180,7 @@ Namespace BusinessLayer
             lf.Letter = "B"
             lc.Add(lf)
 
-            margen_y = margen_y + margen_x
+            margen_y = margen_y + delta_y
             tabIndex = tabIndex + SubtabIndex
             lf = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
             lf.Coord_X = 5
@@ -200,7 +200,7 @@ Namespace BusinessLayer
             lf.Letter = "C"
             lc.Add(lf)
 
-            margen_y = margen_y + margen_x
+            margen_y = margen_y + delta_y
             tabIndex = tabIndex + SubtabIndex
             lf = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
             lf.Coord_X = 5
@@ -220,7 +220,7 @@ Namespace BusinessLayer
             lf.Letter = "D"
             lc.Add(lf)
 
-            margen_y = margen_y + margen_x
+            margen_y = margen_y + delta_y
             tabIndex = tabIndex + SubtabIndex
             lf = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
             lf.Coord_X = 5
@@ -240,7 +240,7 @@ Namespace BusinessLayer
             lf.Letter = "E"
             lc.Add(lf)
 
-            margen_y = margen_y + margen_x
+            margen_y = margen_y + delta_y
             tabIndex = tabIndex + SubtabIndex
             lf = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
             lf.Coord_X = 5
@@ -260,7 +260,7 @@ Namespace BusinessLayer
             lf.Letter = "F"
             lc.Add(lf)
 
-            margen_y = margen_y + margen_x
+            margen_y = margen_y + delta_y
             tabIndex = tabIndex + SubtabIndex
             lf = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
             lf.Coord_X = 5
@@ -280,7 +280,7 @@ Namespace BusinessLayer
             lf.Letter = "G"
             lc.Add(lf)
 
-            margen_y = margen_y + margen_x
+            margen_y = margen_y + delta_y
             tabIndex = tabIndex + SubtabIndex
             lf = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
             lf.Coord_X = 5
@@ -300,7 +300,7 @@ Namespace BusinessLayer
             lf.Letter = "H"
             lc.Add(lf)
 
-            margen_y = margen_y + margen_x
+            margen_y = margen_y + delta_y
             tabIndex = tabIndex + SubtabIndex
             lf = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
             lf.Coord_X = 5
