@@ -547,14 +547,14 @@ Namespace BusinessLayer
                 ' end on day 40, SetOcupacion runs for 1–16, then 17–32, then 33–40 after the
                 ' loop. If the range fits in one window, or the end is before the start, only the
                 ' call after the loop runs.
-                Dim SIgFhaFinal As Date = DateAdd(DateInterval.Day, 15, FhaInicial)
+                Dim SigFhaFinal As Date = DateAdd(DateInterval.Day, 15, FhaInicial)
                 ' The loop advances FhaInicial, so the original start is kept here for the final
                 ' read.
                 Dim FhaInicialOrigen As Date = FhaInicial
-                While SIgFhaFinal < FhaFinal
-                    SetOcupacion(HotelCode, FhaInicial, SIgFhaFinal, ServiceWindows)
-                    FhaInicial = DateAdd(DateInterval.Day, 1, SIgFhaFinal)
-                    SIgFhaFinal = DateAdd(DateInterval.Day, 15, FhaInicial)
+                While SigFhaFinal < FhaFinal
+                    SetOcupacion(HotelCode, FhaInicial, SigFhaFinal, ServiceWindows)
+                    FhaInicial = DateAdd(DateInterval.Day, 1, SigFhaFinal)
+                    SigFhaFinal = DateAdd(DateInterval.Day, 15, FhaInicial)
                 End While
                 SetOcupacion(HotelCode, FhaInicial, FhaFinal, ServiceWindows)
                 ' Reads back from storage after every window has been saved. The read is filtered
@@ -595,8 +595,8 @@ Namespace BusinessLayer
         ''' </summary>
         Public Function GetOrCreateDefaultSubset() As eBook.EntityObjects.InternalBooks.CLS_SubsetInfo
             Dim SubSetInfo As eBook.EntityObjects.InternalBooks.CLS_SubsetInfo = Nothing
-            Dim oSuBSetBal As New eBook.BusinessLayer.InternalBooks.CLS_SubSet
-            Dim oCurrentSubSet As eBook.EntityObjects.InternalBooks.CLS_SubsetInfo = oSuBSetBal.GetSubSetConfiguration(SubSetName)
+            Dim oSubSetBal As New eBook.BusinessLayer.InternalBooks.CLS_SubSet
+            Dim oCurrentSubSet As eBook.EntityObjects.InternalBooks.CLS_SubsetInfo = oSubSetBal.GetSubSetConfiguration(SubSetName)
             If Not oCurrentSubSet Is Nothing Then
                 SubSetInfo = oCurrentSubSet
             Else
@@ -619,7 +619,7 @@ Namespace BusinessLayer
 
                     ' The id returned by Save is written back, so the returned object refers to
                     ' the stored subset.
-                    oSubSet.Id = oSuBSetBal.Save(oSubSet)
+                    oSubSet.Id = oSubSetBal.Save(oSubSet)
                     SubSetInfo = oSubSet
 
                 End If
