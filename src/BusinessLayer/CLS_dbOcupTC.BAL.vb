@@ -385,14 +385,13 @@ Namespace BusinessLayer
             Dim newId As Integer = 0
             Try
                 If Not EntityObject Is Nothing Then
-                    Dim Obj As EntityObjects.CLS_dbOcupTCINFO = EntityObject
                     If EntityObject.Id = 0 Then
                         'Inserto
                         newId = m_EntityObjectDAL.Insert(EntityObject)
                     Else
                         'actualizo
                         m_EntityObjectDAL.Update(EntityObject)
-                        newId = Obj.Id
+                        newId = EntityObject.Id
                     End If
                     Return newId
                 Else
