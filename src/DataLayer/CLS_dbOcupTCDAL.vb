@@ -284,7 +284,6 @@ Public Class CLS_dbOcupTCDAL
         Try
 
             If EntityObject IsNot Nothing Then
-                Dim Obj As Satelites.eRevMaxCore.EntityObjects.CLS_dbOcupTCINFO = EntityObject
                 Dim FldsAndVals As List(Of Common.DataLayer.CLS_FieldValues) = New List(Of Common.DataLayer.CLS_FieldValues)
                 With EntityObject
                     FldsAndVals.Add(New Common.DataLayer.CLS_FieldValues("num_doc", .Id, eBOOK.DataLayer.ModEnums.FieldType.Numeric))
@@ -305,7 +304,7 @@ Public Class CLS_dbOcupTCDAL
 
                 ' num_doc is sent both in the field list and as the key argument. Id must
                 ' therefore hold the existing record number for the right row to change.
-                Return eBOOK.DataLayer.Functions.UpdateinBook(BookName, FldsAndVals, Nothing, Obj.Id, CONFIG.SystemConnectionString)
+                Return eBOOK.DataLayer.Functions.UpdateinBook(BookName, FldsAndVals, Nothing, EntityObject.Id, CONFIG.SystemConnectionString)
 
             Else
                 Throw New Exception("No recibí el parámetro de .")
