@@ -381,7 +381,6 @@ Namespace BusinessLayer
         ''' that same Id. A Nothing argument throws.
         ''' </summary>
         Public Function Save(EntityObject As EntityObjects.CLS_dbOcupTCINFO) As Integer
-            Dim oEntityDAL As CLS_dbOcupTCDAL
             Dim newId As Integer = 0
             Try
                 If Not EntityObject Is Nothing Then
@@ -422,7 +421,6 @@ Namespace BusinessLayer
         Public Sub SetOcupacion(HotelCode As String, fhaInicial As Date, fhaFinal As Date, ServiceWindows As Boolean)
             Dim oHotelBAL As New CLS_HotelTCBAL
             Dim oHotelInfo As New EntityObjects.CLS_HotelTCInfo
-            Dim oOcupDAL As CLS_dbOcupTCDAL
 
             oHotelInfo.HotelCode = HotelCode
             oHotelInfo = oHotelBAL.GetEntityObject(oHotelInfo)
