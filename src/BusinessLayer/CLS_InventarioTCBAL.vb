@@ -409,7 +409,7 @@ Namespace BusinessLayer
         ''' <summary>
         ''' This returns the requests that share the given MultiId.
         ''' </summary>
-        Public Function GetMutiInventarioPendiente(MultiId As Double) As List(Of CLS_InventarioTCINFO)
+        Public Function GetMultiInventarioPendiente(MultiId As Double) As List(Of CLS_InventarioTCINFO)
             Try
                 Dim objDAL As New CLS_InventarioTCDAL
                 Return objDAL.GetMultiInv(MultiId)
