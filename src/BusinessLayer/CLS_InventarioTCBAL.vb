@@ -732,7 +732,7 @@ Namespace BusinessLayer
                 ' Front calls read occupancy through the back-end query, which takes the hotel
                 ' object. All other calls read it by hotel code.
                 If ocupBAL.FrontMinetra Then
-                    oList = ocupBAL.GetOcupacionByGpoHab_BakEnd(HotelInfo, obj.InvTypeCode, obj.Start, obj.Endd, ServiceWindows)
+                    oList = ocupBAL.GetOcupacionByGpoHab_BackEnd(HotelInfo, obj.InvTypeCode, obj.Start, obj.Endd, ServiceWindows)
                 Else
                     oList = ocupBAL.GetOcupacionByGpoHab(obj.HotelCode, obj.InvTypeCode, obj.Start, obj.Endd, ServiceWindows)
                 End If

@@ -564,7 +564,7 @@ Namespace BusinessLayer
                 Throw New Exception(msg)
             End Try
         End Function
-        Public Function GetOcupacionByGpoHab_BakEnd(HotelInfo As EntityObjects.CLS_HotelTCInfo, Grupo As String, FhaInicial As Date, FhaFinal As Date, ServiceWindows As Boolean) As List(Of EntityObjects.CLS_dbOcupTCINFO)
+        Public Function GetOcupacionByGpoHab_BackEnd(HotelInfo As EntityObjects.CLS_HotelTCInfo, Grupo As String, FhaInicial As Date, FhaFinal As Date, ServiceWindows As Boolean) As List(Of EntityObjects.CLS_dbOcupTCINFO)
             Dim oOcupDAL As New CLS_dbOcupTCDAL
             Try
                 Return SetOcupacion_V2(HotelInfo, Grupo, FhaInicial, FhaFinal, ServiceWindows)
