@@ -1,4 +1,0 @@
-Namespace EntityObjects
-
-
-End Namespace
