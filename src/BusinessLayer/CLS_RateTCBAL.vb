@@ -54,22 +54,22 @@ Namespace BusinessLayer
         Public Function GetTemplateFieldCollection() As CoreFoundation.eBOOK.BusinessLayer.CLS_Template_Field_Collection
             Dim TemplateFields As New CoreFoundation.eBOOK.BusinessLayer.CLS_Template_Field_Collection
             Dim newTemplateField As New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
-            ' movX holds the running Coord_Y and movY the row step of 20, and TabIndex grows by 5
+            ' CoordY holds the running Coord_Y and CoordYInc the row step of 20, and TabIndex grows by 5
             ' per field. For example, RatePlanCode lands at Y=25 with tab 5, and InvTypeCode at
             ' Y=45 with tab 10.
-            Dim movX As Double = 5
-            Dim movY As Double = 20
+            Dim CoordY As Double = 5
+            Dim CoordYInc As Double = 20
             Dim DefaultTabIndex As Double = 0
             Dim addTabIndex As Double = 5
             '---------------------------------------------------------
             'Campos de Encabezado
             '---------------------------------------------------------
-            movX += movY
+            CoordY += CoordYInc
             DefaultTabIndex += addTabIndex
             newTemplateField = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
             newTemplateField.BaseField = 1
             newTemplateField.Coord_X = 5
-            newTemplateField.Coord_Y = movX
+            newTemplateField.Coord_Y = CoordY
             newTemplateField.Description = "RateList"
             ' FieldName, together with SectionType "E", is the key SetHelpDefault searches by.
             ' Renaming RatePlanCode, InvTypeCode or CurrencyCode stops their lookup help from
@@ -87,11 +87,11 @@ Namespace BusinessLayer
             newTemplateField.ActualizaChecka = True
             TemplateFields.Add(newTemplateField)
             '
-            movX += movY
+            CoordY += CoordYInc
             DefaultTabIndex += addTabIndex
             newTemplateField = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
             newTemplateField.Coord_X = 5
-            newTemplateField.Coord_Y = movX
+            newTemplateField.Coord_Y = CoordY
             newTemplateField.Description = "InvTypeCode"
             newTemplateField.FieldName = "InvTypeCode"
             newTemplateField.FieldType = "CLAVE"
@@ -106,14 +106,14 @@ Namespace BusinessLayer
             newTemplateField.ActualizaChecka = True
             TemplateFields.Add(newTemplateField)
             '
-            movX = 5
-            ' movX was reset to 5 just above, so the visible fields restart at the top. Start is
+            CoordY = 5
+            ' CoordY was reset to 5 just above, so the visible fields restart at the top. Start is
             ' at Y=5, Endd at Y=25 and the weekday row at Y=45, the same Y values as the two
             ' hidden key fields above.
             DefaultTabIndex += addTabIndex
             newTemplateField = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
             newTemplateField.Coord_X = 5
-            newTemplateField.Coord_Y = movX
+            newTemplateField.Coord_Y = CoordY
             newTemplateField.Description = "Start"
             newTemplateField.FieldName = "Start"
             newTemplateField.FieldType = "FECHA"
@@ -128,11 +128,11 @@ Namespace BusinessLayer
             newTemplateField.ActualizaChecka = True
             TemplateFields.Add(newTemplateField)
             '
-            movX += movY
+            CoordY += CoordYInc
             DefaultTabIndex += addTabIndex
             newTemplateField = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
             newTemplateField.Coord_X = 5
-            newTemplateField.Coord_Y = movX
+            newTemplateField.Coord_Y = CoordY
             newTemplateField.Description = "Endd"
             newTemplateField.FieldName = "Endd"
             newTemplateField.FieldType = "FECHA"
@@ -147,14 +147,14 @@ Namespace BusinessLayer
             newTemplateField.ActualizaChecka = True
             TemplateFields.Add(newTemplateField)
             '
-            movX += movY
+            CoordY += CoordYInc
             DefaultTabIndex += addTabIndex
-            ' The seven weekday checkboxes share one row at Y=45, and movX is not advanced between
+            ' The seven weekday checkboxes share one row at Y=45, and CoordY is not advanced between
             ' them. Coord_X steps down by 170, from Sun at 1025 to Mon at 5, so they are added
             ' right to left.
             newTemplateField = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
             newTemplateField.Coord_X = 1025
-            newTemplateField.Coord_Y = movX
+            newTemplateField.Coord_Y = CoordY
             newTemplateField.Description = "Sun"
             newTemplateField.FieldName = "Sun"
             newTemplateField.FieldType = "SINO"
@@ -172,7 +172,7 @@ Namespace BusinessLayer
             DefaultTabIndex += addTabIndex
             newTemplateField = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
             newTemplateField.Coord_X = 855
-            newTemplateField.Coord_Y = movX
+            newTemplateField.Coord_Y = CoordY
             newTemplateField.Description = "Sat"
             newTemplateField.FieldName = "Sat"
             newTemplateField.FieldType = "SINO"
@@ -191,7 +191,7 @@ Namespace BusinessLayer
             DefaultTabIndex += addTabIndex
             newTemplateField = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
             newTemplateField.Coord_X = 685
-            newTemplateField.Coord_Y = movX
+            newTemplateField.Coord_Y = CoordY
             newTemplateField.Description = "Fri"
             newTemplateField.FieldName = "Fri"
             newTemplateField.FieldType = "SINO"
@@ -212,7 +212,7 @@ Namespace BusinessLayer
             DefaultTabIndex += addTabIndex
             newTemplateField = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
             newTemplateField.Coord_X = 515
-            newTemplateField.Coord_Y = movX
+            newTemplateField.Coord_Y = CoordY
             newTemplateField.Description = "Thur"
             newTemplateField.FieldName = "Thur"
             newTemplateField.FieldType = "SINO"
@@ -230,7 +230,7 @@ Namespace BusinessLayer
             DefaultTabIndex += addTabIndex
             newTemplateField = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
             newTemplateField.Coord_X = 345
-            newTemplateField.Coord_Y = movX
+            newTemplateField.Coord_Y = CoordY
             newTemplateField.Description = "Weds"
             newTemplateField.FieldName = "Weds"
             newTemplateField.FieldType = "SINO"
@@ -248,7 +248,7 @@ Namespace BusinessLayer
             DefaultTabIndex += addTabIndex
             newTemplateField = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
             newTemplateField.Coord_X = 175
-            newTemplateField.Coord_Y = movX
+            newTemplateField.Coord_Y = CoordY
             newTemplateField.Description = "Tue"
             newTemplateField.FieldName = "Tue"
             newTemplateField.FieldType = "SINO"
@@ -266,7 +266,7 @@ Namespace BusinessLayer
             DefaultTabIndex += addTabIndex
             newTemplateField = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
             newTemplateField.Coord_X = 5
-            newTemplateField.Coord_Y = movX
+            newTemplateField.Coord_Y = CoordY
             newTemplateField.Description = "Mon"
             newTemplateField.FieldName = "Mon"
             newTemplateField.FieldType = "SINO"
@@ -281,13 +281,13 @@ Namespace BusinessLayer
             newTemplateField.ActualizaChecka = True
             TemplateFields.Add(newTemplateField)
             '
-            movX += movY
+            CoordY += CoordYInc
             DefaultTabIndex += addTabIndex
             ' Rows continue 20 apart from here. CurrencyCode is at Y=65 with tab 60, and Delta,
             ' the last field, is at Y=225 with tab 100.
             newTemplateField = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
             newTemplateField.Coord_X = 5
-            newTemplateField.Coord_Y = movX
+            newTemplateField.Coord_Y = CoordY
             newTemplateField.Description = "CurrencyCode"
             newTemplateField.FieldName = "CurrencyCode"
             newTemplateField.FieldType = "CLAVE"
@@ -302,11 +302,11 @@ Namespace BusinessLayer
             newTemplateField.ActualizaChecka = True
             TemplateFields.Add(newTemplateField)
             '
-            movX += movY
+            CoordY += CoordYInc
             DefaultTabIndex += addTabIndex
             newTemplateField = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
             newTemplateField.Coord_X = 5
-            newTemplateField.Coord_Y = movX
+            newTemplateField.Coord_Y = CoordY
             newTemplateField.Description = "RateTimeUnit"
             newTemplateField.FieldName = "RateTimeUnit"
             newTemplateField.FieldType = "TEXTO"
@@ -322,11 +322,11 @@ Namespace BusinessLayer
             newTemplateField.DefaultValue = "Day"
             TemplateFields.Add(newTemplateField)
             '
-            movX += movY
+            CoordY += CoordYInc
             DefaultTabIndex += addTabIndex
             newTemplateField = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
             newTemplateField.Coord_X = 5
-            newTemplateField.Coord_Y = movX
+            newTemplateField.Coord_Y = CoordY
             newTemplateField.Description = "UnitMultiplier"
             newTemplateField.FieldName = "UnitMultiplier"
             newTemplateField.FieldType = "TEXTO"
@@ -342,11 +342,11 @@ Namespace BusinessLayer
             newTemplateField.DefaultValue = "1"
             TemplateFields.Add(newTemplateField)
             '
-            movX += movY
+            CoordY += CoordYInc
             DefaultTabIndex += addTabIndex
             newTemplateField = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
             newTemplateField.Coord_X = 5
-            newTemplateField.Coord_Y = movX
+            newTemplateField.Coord_Y = CoordY
             newTemplateField.Description = "Tarifa1P"
             newTemplateField.FieldName = "Tarifa1P"
             newTemplateField.FieldType = "NUMERO"
@@ -362,11 +362,11 @@ Namespace BusinessLayer
             newTemplateField.DefaultValue = "0"
             TemplateFields.Add(newTemplateField)
             '
-            movX += movY
+            CoordY += CoordYInc
             DefaultTabIndex += addTabIndex
             newTemplateField = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
             newTemplateField.Coord_X = 5
-            newTemplateField.Coord_Y = movX
+            newTemplateField.Coord_Y = CoordY
             newTemplateField.Description = "Tarifa2P"
             newTemplateField.FieldName = "Tarifa2P"
             newTemplateField.FieldType = "NUMERO"
@@ -382,11 +382,11 @@ Namespace BusinessLayer
             newTemplateField.DefaultValue = "0"
             TemplateFields.Add(newTemplateField)
             '
-            movX += movY
+            CoordY += CoordYInc
             DefaultTabIndex += addTabIndex
             newTemplateField = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
             newTemplateField.Coord_X = 5
-            newTemplateField.Coord_Y = movX
+            newTemplateField.Coord_Y = CoordY
             newTemplateField.Description = "Extra"
             newTemplateField.FieldName = "Extra"
             newTemplateField.FieldType = "NUMERO"
@@ -402,11 +402,11 @@ Namespace BusinessLayer
             newTemplateField.DefaultValue = "0"
             TemplateFields.Add(newTemplateField)
             '
-            movX += movY
+            CoordY += CoordYInc
             DefaultTabIndex += addTabIndex
             newTemplateField = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
             newTemplateField.Coord_X = 5
-            newTemplateField.Coord_Y = movX
+            newTemplateField.Coord_Y = CoordY
             newTemplateField.Description = "Child"
             newTemplateField.FieldName = "Child"
             newTemplateField.FieldType = "NUMERO"
@@ -422,13 +422,13 @@ Namespace BusinessLayer
             newTemplateField.DefaultValue = "0"
             TemplateFields.Add(newTemplateField)
             '
-            movX += movY
+            CoordY += CoordYInc
             DefaultTabIndex += addTabIndex
             ' Remove and Delta are the flags the three-argument GetRates filters on. Delta is also
             ' the name of the trigger SetTriggers registers for updates.
             newTemplateField = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
             newTemplateField.Coord_X = 5
-            newTemplateField.Coord_Y = movX
+            newTemplateField.Coord_Y = CoordY
             newTemplateField.Description = "Remove"
             newTemplateField.FieldName = "Remove"
             newTemplateField.FieldType = "SINO"
@@ -443,11 +443,11 @@ Namespace BusinessLayer
             newTemplateField.ActualizaChecka = True
             TemplateFields.Add(newTemplateField)
             '
-            movX += movY
+            CoordY += CoordYInc
             DefaultTabIndex += addTabIndex
             newTemplateField = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
             newTemplateField.Coord_X = 5
-            newTemplateField.Coord_Y = movX
+            newTemplateField.Coord_Y = CoordY
             newTemplateField.Description = "Delta"
             newTemplateField.FieldName = "Delta"
             newTemplateField.FieldType = "SINO"
