@@ -606,8 +606,8 @@ Namespace BusinessLayer
                 m_IntegradorConfigInfo = ChkIntegrador
             Else
                 Dim m_Book As New eBOOK.BusinessLayer.CLS_Book
-                Dim RateListBookId As Integer = m_Book.GetId(BookName)
-                If RateListBookId > 0 Then
+                Dim RateBookId As Integer = m_Book.GetId(BookName)
+                If RateBookId > 0 Then
                     ' The schedule is fetched or created first because its Id goes into ScheduleId
                     ' before the integrator is saved.
                     Dim ScheduleInfo As eBOOK.EntityObjects.InternalBooks.CLS_ScheduleConfigInfo = New eBOOK.BusinessLayer.DefaultBooks.Client().GetOrCreateDefaultSchedule()
@@ -615,7 +615,7 @@ Namespace BusinessLayer
                     ' object.
                     If ChkIntegrador Is Nothing Then ChkIntegrador = New eBook.EntityObjects.InternalBooks.CLS_IntegradorConfigInfo
                     With ChkIntegrador
-                        .BookId = RateListBookId
+                        .BookId = RateBookId
                         .Clave = m_DefaultIntegradorCode
                         .Descripcion = "Integrador default del sistema para ver los RatePlan."
                         .Nombre = "Integrador RatePlan"
@@ -736,8 +736,8 @@ Namespace BusinessLayer
         ''' </summary>
         Public Sub SetTriggers()
             Try
-                Dim m_RateList As New eBOOK.BusinessLayer.CLS_Book
-                Dim BookId As Integer = m_RateList.GetId(BookName)
+                Dim m_Book As New eBOOK.BusinessLayer.CLS_Book
+                Dim BookId As Integer = m_Book.GetId(BookName)
                 Dim m_Trigger As New eBOOK.BusinessLayer.InternalBooks.CLS_TriggersSQL_BAL
                 Dim m_TriggerSQL_Info As New eBOOK.EntityObjects.InternalBooks.CLS_TriggersSQL_Info
                 Dim m_Parameters As New eBOOK.BusinessLayer.InternalBooks.CLS_ProgramParametersBAL
