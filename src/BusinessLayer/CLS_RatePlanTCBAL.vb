@@ -1194,11 +1194,11 @@ Namespace BusinessLayer
                     End With
                 End If
 
-                Dim BAL_Categoria As New CLS_RatePlanNotifTypeTCBAL
-                Dim _templateField_Categoria As CoreFoundation.eBOOK.BusinessLayer.CLS_Template_Field_Collection = CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields.FindBy(New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields With {.FieldName = "RatePlanNotifType", .SectionType = "E", .TemplateId = _Book.TemplateId})
-                If Not _templateField_Categoria Is Nothing AndAlso _templateField_Categoria.Count > 0 Then
-                    With _templateField_Categoria(0)
-                        .HelpId = BAL_Categoria.GetHelpId
+                Dim BAL_RatePlanNotifType As New CLS_RatePlanNotifTypeTCBAL
+                Dim _templateField_RatePlanNotifType As CoreFoundation.eBOOK.BusinessLayer.CLS_Template_Field_Collection = CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields.FindBy(New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields With {.FieldName = "RatePlanNotifType", .SectionType = "E", .TemplateId = _Book.TemplateId})
+                If Not _templateField_RatePlanNotifType Is Nothing AndAlso _templateField_RatePlanNotifType.Count > 0 Then
+                    With _templateField_RatePlanNotifType(0)
+                        .HelpId = BAL_RatePlanNotifType.GetHelpId
                         .Save()
                     End With
                 End If
