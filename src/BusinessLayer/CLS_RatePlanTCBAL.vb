@@ -1072,46 +1072,46 @@ Namespace BusinessLayer
                     Dim _BALButton As New CoreFoundation.eBook.BusinessLayer.InternalBooks.CLS_Button
 
                     'Boton para el proceso Overlay
-                    Dim _Button As New CoreFoundation.eBOOK.EntityObjects.InternalBooks.CLS_ButtonInfo
-                    _Button.ProgramName = CoreFoundation.eBOOK.EntityObjects.InternalBooks.CLS_ButtonInfo.eProgramName.Custom.ToString()
-                    _Button.Prompt = "Overlay"
-                    _Button.ProgramSectionName = CoreFoundation.eBOOK.EntityObjects.InternalBooks.CLS_ButtonInfo.eSectionProgramName.Bd.ToString()
-                    _Button.Description = "Envia con Overlay RatePlan Seleccionados"
-                    _Button.MinetraOptionType = CoreFoundation.Welravia.EntityObjects.CLS_OptionTypeInfo.eMinetraElement.Proceso
-                    _Button.ProcessType = CoreFoundation.eBOOK.EntityObjects.InternalBooks.CLS_ButtonInfo.eType.Process
+                    Dim _ButtonOverlay As New CoreFoundation.eBOOK.EntityObjects.InternalBooks.CLS_ButtonInfo
+                    _ButtonOverlay.ProgramName = CoreFoundation.eBOOK.EntityObjects.InternalBooks.CLS_ButtonInfo.eProgramName.Custom.ToString()
+                    _ButtonOverlay.Prompt = "Overlay"
+                    _ButtonOverlay.ProgramSectionName = CoreFoundation.eBOOK.EntityObjects.InternalBooks.CLS_ButtonInfo.eSectionProgramName.Bd.ToString()
+                    _ButtonOverlay.Description = "Envia con Overlay RatePlan Seleccionados"
+                    _ButtonOverlay.MinetraOptionType = CoreFoundation.Welravia.EntityObjects.CLS_OptionTypeInfo.eMinetraElement.Proceso
+                    _ButtonOverlay.ProcessType = CoreFoundation.eBOOK.EntityObjects.InternalBooks.CLS_ButtonInfo.eType.Process
                     ' The code matches what SetProcessDefault builds ("Procedure_" + "Process_" +
                     ' name). Renaming either side breaks the link; the Delta, Remove and Sync
                     ' buttons follow the same pattern.
-                    _Button.OptionTypeId = New CoreFoundation.eBook.BusinessLayer.InternalBooks.CLS_ProceduresDbBAL().GetEntityObjects("Procedure_Process_Overlay").Id
-                    _Button.MinetraParameters = "FILTER_RESP01=NUM_DOC"
-                    _Button.IdConfiguracion = _Subset.Id
-                    _BALButton.Save(_Button)
+                    _ButtonOverlay.OptionTypeId = New CoreFoundation.eBook.BusinessLayer.InternalBooks.CLS_ProceduresDbBAL().GetEntityObjects("Procedure_Process_Overlay").Id
+                    _ButtonOverlay.MinetraParameters = "FILTER_RESP01=NUM_DOC"
+                    _ButtonOverlay.IdConfiguracion = _Subset.Id
+                    _BALButton.Save(_ButtonOverlay)
 
                     'Boton para el proceso de Delta
-                    Dim _Button2 As New CoreFoundation.eBOOK.EntityObjects.InternalBooks.CLS_ButtonInfo
-                    _Button2.ProgramName = CoreFoundation.eBOOK.EntityObjects.InternalBooks.CLS_ButtonInfo.eProgramName.Custom.ToString()
-                    _Button2.Prompt = "Delta"
-                    _Button2.ProgramSectionName = CoreFoundation.eBOOK.EntityObjects.InternalBooks.CLS_ButtonInfo.eSectionProgramName.Bd.ToString()
-                    _Button2.Description = "Envia con Delta RatePlan Seleccionados"
-                    _Button2.MinetraOptionType = CoreFoundation.Welravia.EntityObjects.CLS_OptionTypeInfo.eMinetraElement.Proceso
-                    _Button2.ProcessType = CoreFoundation.eBOOK.EntityObjects.InternalBooks.CLS_ButtonInfo.eType.Process
-                    _Button2.OptionTypeId = New CoreFoundation.eBook.BusinessLayer.InternalBooks.CLS_ProceduresDbBAL().GetEntityObjects("Procedure_Process_Delta").Id
-                    _Button2.MinetraParameters = "FILTER_RESP01=NUM_DOC"
-                    _Button2.IdConfiguracion = _Subset.Id
-                    _BALButton.Save(_Button2)
+                    Dim _ButtonDelta As New CoreFoundation.eBOOK.EntityObjects.InternalBooks.CLS_ButtonInfo
+                    _ButtonDelta.ProgramName = CoreFoundation.eBOOK.EntityObjects.InternalBooks.CLS_ButtonInfo.eProgramName.Custom.ToString()
+                    _ButtonDelta.Prompt = "Delta"
+                    _ButtonDelta.ProgramSectionName = CoreFoundation.eBOOK.EntityObjects.InternalBooks.CLS_ButtonInfo.eSectionProgramName.Bd.ToString()
+                    _ButtonDelta.Description = "Envia con Delta RatePlan Seleccionados"
+                    _ButtonDelta.MinetraOptionType = CoreFoundation.Welravia.EntityObjects.CLS_OptionTypeInfo.eMinetraElement.Proceso
+                    _ButtonDelta.ProcessType = CoreFoundation.eBOOK.EntityObjects.InternalBooks.CLS_ButtonInfo.eType.Process
+                    _ButtonDelta.OptionTypeId = New CoreFoundation.eBook.BusinessLayer.InternalBooks.CLS_ProceduresDbBAL().GetEntityObjects("Procedure_Process_Delta").Id
+                    _ButtonDelta.MinetraParameters = "FILTER_RESP01=NUM_DOC"
+                    _ButtonDelta.IdConfiguracion = _Subset.Id
+                    _BALButton.Save(_ButtonDelta)
 
                     'Boton para el proceso de Remove
-                    Dim _Button3 As New CoreFoundation.eBOOK.EntityObjects.InternalBooks.CLS_ButtonInfo
-                    _Button3.ProgramName = CoreFoundation.eBOOK.EntityObjects.InternalBooks.CLS_ButtonInfo.eProgramName.Custom.ToString()
-                    _Button3.Prompt = "Remove"
-                    _Button3.ProgramSectionName = CoreFoundation.eBOOK.EntityObjects.InternalBooks.CLS_ButtonInfo.eSectionProgramName.Bd.ToString()
-                    _Button3.Description = "Envia con Remove RatePlan Seleccionados"
-                    _Button3.MinetraOptionType = CoreFoundation.Welravia.EntityObjects.CLS_OptionTypeInfo.eMinetraElement.Proceso
-                    _Button3.ProcessType = CoreFoundation.eBOOK.EntityObjects.InternalBooks.CLS_ButtonInfo.eType.Process
-                    _Button3.OptionTypeId = New CoreFoundation.eBook.BusinessLayer.InternalBooks.CLS_ProceduresDbBAL().GetEntityObjects("Procedure_Process_Remove").Id
-                    _Button3.MinetraParameters = "FILTER_RESP01=NUM_DOC"
-                    _Button3.IdConfiguracion = _Subset.Id
-                    _BALButton.Save(_Button3)
+                    Dim _ButtonRemove As New CoreFoundation.eBOOK.EntityObjects.InternalBooks.CLS_ButtonInfo
+                    _ButtonRemove.ProgramName = CoreFoundation.eBOOK.EntityObjects.InternalBooks.CLS_ButtonInfo.eProgramName.Custom.ToString()
+                    _ButtonRemove.Prompt = "Remove"
+                    _ButtonRemove.ProgramSectionName = CoreFoundation.eBOOK.EntityObjects.InternalBooks.CLS_ButtonInfo.eSectionProgramName.Bd.ToString()
+                    _ButtonRemove.Description = "Envia con Remove RatePlan Seleccionados"
+                    _ButtonRemove.MinetraOptionType = CoreFoundation.Welravia.EntityObjects.CLS_OptionTypeInfo.eMinetraElement.Proceso
+                    _ButtonRemove.ProcessType = CoreFoundation.eBOOK.EntityObjects.InternalBooks.CLS_ButtonInfo.eType.Process
+                    _ButtonRemove.OptionTypeId = New CoreFoundation.eBook.BusinessLayer.InternalBooks.CLS_ProceduresDbBAL().GetEntityObjects("Procedure_Process_Remove").Id
+                    _ButtonRemove.MinetraParameters = "FILTER_RESP01=NUM_DOC"
+                    _ButtonRemove.IdConfiguracion = _Subset.Id
+                    _BALButton.Save(_ButtonRemove)
 
                     'Boton para el proceso de Sincronziación de Rate Plan
                     Dim _ButtonSync As New CoreFoundation.eBOOK.EntityObjects.InternalBooks.CLS_ButtonInfo
