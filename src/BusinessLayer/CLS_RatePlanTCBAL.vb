@@ -1009,7 +1009,6 @@ Namespace BusinessLayer
             Try
                 'Revisamos que la información este OK
                 If Not EntityObject Is Nothing Then
-                    Dim _EntityObject As CLS_RatePlanTCINFO = EntityObject
 
                     'Guardamos de manera diferente en base a si tiene Id o no
                     If EntityObject.Id = 0 Then
@@ -1018,7 +1017,7 @@ Namespace BusinessLayer
                     Else
                         'Actualizamos el nuevo registro
                         m_EntityObjectDAL.Update(EntityObject)
-                        _Id = _EntityObject.Id
+                        _Id = EntityObject.Id
                     End If
                     Return _Id
                 Else
