@@ -1706,9 +1706,9 @@ Public Class CLS_ReservacionesTCBAL
             Return "Ok"
         Catch ex As Exception
 
-            Dim respuesta As String = String.Format("CLS_ReservacionesTCDAL.ResponseInterfase: {0}", ex.Message)
-            Console.WriteLine(respuesta)
-            Throw New Exception(respuesta)
+            Dim strError As String = String.Format("CLS_ReservacionesTCDAL.ResponseInterfase: {0}", ex.Message)
+            Console.WriteLine(strError)
+            Throw New Exception(strError)
         End Try
 
     End Function
@@ -1790,8 +1790,8 @@ Public Class CLS_ReservacionesTCBAL
             request.Timeout = 15000
             request.Headers.Add("SOAPAction", "URI-of-action")
 
-            Using requestStream1 As System.IO.Stream = request.GetRequestStream()
-                requestStream1.Write(xmlbyte, 0, xmlbyte.Length)
+            Using requestStream As System.IO.Stream = request.GetRequestStream()
+                requestStream.Write(xmlbyte, 0, xmlbyte.Length)
             End Using
             ' GetResponse throws on HTTP error statuses and on timeout. The catch below rethrows
             ' with the method name, and SetNewMensaje is then never called.
@@ -2060,13 +2060,13 @@ Public Class CLS_ReservacionesTCBAL
                 If diasEstancia = 0 Then diasEstancia = 1
                 ' The rate per night comes from the after-tax total only. Unlike
                 ' CadenaReservaServer1, enhancements are not added here.
-                Dim Tarifa1 As Double = (If(String.IsNullOrEmpty(.AmountAfterTax), 0.0, Convert.ToDouble(.AmountAfterTax))) / diasEstancia
+                Dim Tarifa As Double = (If(String.IsNullOrEmpty(.AmountAfterTax), 0.0, Convert.ToDouble(.AmountAfterTax))) / diasEstancia
                 ' When the after-tax amount is missing or zero, the before-tax amount per night is
                 ' grossed up by 1.19. For example, "300" before tax over 3 nights gives 100 × 1.19
                 ' = 119.
-                If Tarifa1 = 0 Then
-                    Tarifa1 = (If(String.IsNullOrEmpty(.AmountBeforeTax), 0.0, Convert.ToDouble(.AmountBeforeTax))) / diasEstancia
-                    Tarifa1 *= 1.19
+                If Tarifa = 0 Then
+                    Tarifa = (If(String.IsNullOrEmpty(.AmountBeforeTax), 0.0, Convert.ToDouble(.AmountBeforeTax))) / diasEstancia
+                    Tarifa *= 1.19
                 End If
 
                 Dim formp As String = ""
@@ -2109,7 +2109,7 @@ Public Class CLS_ReservacionesTCBAL
                 Registro_Info.telda = String.Format("Market Code: {0} Rate Plan: {1} Room Type: {2} Source Of Buisnes: {3} ", .MarketCode, .RatePlanCode, .RoomTypeCode, .SourceOfBusiness)
                 Registro_Info.paisda = If(String.IsNullOrEmpty(.CountryName), "", EliminarEspeciales(.CountryName.ToUpper, "¡¢£¤¥¦§¨©ª«¬®¯°±²³´µ¶·¸¹º»¼½¾¿ÀÂÃÄÅÆÇÈÊËÌÎÏÐÑÒÔÕÖ×ØÙÛÜÝÞßàâãäåæçèêëìîïðñòôõö÷øùûüýþÿŒœŠšŸƒ†‡•…‰€™", "?"))
                 Registro_Info.nomciada = String.Empty
-                Registro_Info.tarifada = Tarifa1
+                Registro_Info.tarifada = Tarifa
                 Registro_Info.numcuada = CDec(If(String.IsNullOrEmpty(.NumberOfUnits), "0", .NumberOfUnits))
                 ' Dates here use YYYY-MM-DD with hyphens, unlike the YYYYMMDD used by
                 ' CadenaReservaServer1.
