@@ -320,23 +320,23 @@ Public Class CLS_ReservacionesTCDAL
         Try
             Dim TableName = CoreFoundation.eBOOK.DataLayer.Functions.GetHeaderTableName(BookName, PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
 
-            Dim sHotelCode = ""
+            Dim sHotelFilter = ""
             ' HotelCode must not be Nothing, because Trim is called on it first and would throw.
             ' That failure surfaces as the wrapped exception below. Pass an empty or blank string
             ' to read every hotel.
             If String.IsNullOrEmpty(HotelCode.Trim()) Then
-                sHotelCode = ""
+                sHotelFilter = ""
             Else
                 ' The clause starts with And and relies on the space before {1} in the query
                 ' below. The code is trimmed and its single quotes are doubled before it goes into
                 ' the literal. Example: HotelCode " H1 " gives "And HotelCode = 'H1'".
-                sHotelCode = String.Format("And HotelCode = '{0}'", Replace(HotelCode.Trim(), "'", "''"))
+                sHotelFilter = String.Format("And HotelCode = '{0}'", Replace(HotelCode.Trim(), "'", "''"))
             End If
 
             ' Estatus > 0 is the pending test. Setting a record's Estatus to zero or below through
             ' SetEstatus or Update takes it out of this list. No ORDER BY is given, so rows come
             ' back in whatever order the database returns them.
-            Dim dt As DataTable = PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(String.Format("Select * from {0} where NUM_DOC > 0 AND Estatus > 0 {1} ", TableName, sHotelCode), PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+            Dim dt As DataTable = PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(String.Format("Select * from {0} where NUM_DOC > 0 AND Estatus > 0 {1} ", TableName, sHotelFilter), PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
             Dim Lista As New List(Of CLS_ReservacionesTCINFO)
             If Not dt Is Nothing AndAlso dt.Rows.Count > 0 Then
                 ' Each row gets its own new object. A null column yields "" for text fields and 0
