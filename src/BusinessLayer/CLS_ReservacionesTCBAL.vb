@@ -1342,8 +1342,7 @@ Public Class CLS_ReservacionesTCBAL
     ''' </summary>
     Public Function GetEntityObject(ByVal Id As Integer) As CLS_ReservacionesTCINFO
         Try
-            Dim rcDAL As New CLS_ReservacionesTCDAL()
-            Return rcDAL.GetEntityObject(Id)
+            Return New CLS_ReservacionesTCDAL().GetEntityObject(Id)
         Catch ex As Exception
             Dim strError As String = String.Format("CLS_ReservacionesTCBAL.GetEntityObject: {0}", ex.Message)
             Console.WriteLine(strError)
@@ -1353,8 +1352,7 @@ Public Class CLS_ReservacionesTCBAL
 
     Public Function GetEntityObject(ByVal UniqueId As String) As CLS_ReservacionesTCINFO
         Try
-            Dim rcDAL As New CLS_ReservacionesTCDAL()
-            Return rcDAL.GetEntityObject(UniqueId)
+            Return New CLS_ReservacionesTCDAL().GetEntityObject(UniqueId)
         Catch ex As Exception
             Dim strError As String = String.Format("CLS_ReservacionesTCBAL.GetEntityObject: {0}", ex.Message)
             Console.WriteLine(strError)
@@ -1364,8 +1362,7 @@ Public Class CLS_ReservacionesTCBAL
 
     Public Function GetEntityObject(ByVal data As Object) As List(Of CLS_ReservacionesTCINFO)
         Try
-            Dim rcDAL As New CLS_ReservacionesTCDAL()
-            Return rcDAL.GetEntityObject(data)
+            Return New CLS_ReservacionesTCDAL().GetEntityObject(data)
         Catch ex As Exception
             Dim strError As String = String.Format("CLS_ReservacionesTCBAL.GetEntityObject: {0}", ex.Message)
             Console.WriteLine(strError)
@@ -2005,8 +2002,7 @@ Public Class CLS_ReservacionesTCBAL
     ''' </summary>
     Public Function GetEntityObject2(ResID_Value As String) As CLS_ReservacionesTCINFO
         Try
-            Dim rcDAL As New CLS_ReservacionesTCDAL()
-            Return rcDAL.GetEntityObject2(ResID_Value)
+            Return New CLS_ReservacionesTCDAL().GetEntityObject2(ResID_Value)
         Catch ex As Exception
             Dim strError As String = String.Format("CLS_ReservacionesTCBAL.GetEntityObject: {0}", ex.Message)
             Console.WriteLine(strError)
