@@ -1826,13 +1826,13 @@ Public Class CLS_ReservacionesTCBAL
 
                 With EntityObject
 
-                    Dim EntRes As CLS_ReservacionesTCINFO = New CLS_ReservacionesTCDAL().GetEntityObject2(EntityObject.ResID_Value)
+                    Dim EntRes As CLS_ReservacionesTCINFO = New CLS_ReservacionesTCDAL().GetEntityObjectByResID(EntityObject.ResID_Value)
                     If EntRes.Id = 0 Then
                         Id = m_EntityObjectDAL.Insert(EntityObject)
                     Else
                         ' Writing the stored Id into EntityObject is what lets Update target the
                         ' existing row. The caller's object keeps this Id afterwards.
-                        EntityObject.Id = (New CLS_ReservacionesTCDAL().GetEntityObject2(EntityObject.ResID_Value)).Id
+                        EntityObject.Id = (New CLS_ReservacionesTCDAL().GetEntityObjectByResID(EntityObject.ResID_Value)).Id
                         m_EntityObjectDAL.Update(EntityObject)
                         Id = .Id
                     End If
@@ -2000,9 +2000,9 @@ Public Class CLS_ReservacionesTCBAL
     ''' <summary>
     ''' Lookup by ResID_Value. Save relies on it returning a record with Id 0 when nothing matches.
     ''' </summary>
-    Public Function GetEntityObject2(ResID_Value As String) As CLS_ReservacionesTCINFO
+    Public Function GetEntityObjectByResID(ResID_Value As String) As CLS_ReservacionesTCINFO
         Try
-            Return New CLS_ReservacionesTCDAL().GetEntityObject2(ResID_Value)
+            Return New CLS_ReservacionesTCDAL().GetEntityObjectByResID(ResID_Value)
         Catch ex As Exception
             Dim strError As String = String.Format("CLS_ReservacionesTCBAL.GetEntityObject: {0}", ex.Message)
             Console.WriteLine(strError)

@@ -645,7 +645,7 @@ Public Class CLS_ReservacionesTCDAL
     ''' Obtener Entidad Reservaciones TC
     ''' </summary>
     ''' <param name="ResID_Value">Identificador de la Reservacion en el canal</param>
-    Public Overloads Function [GetEntityObject2](ByVal ResID_Value As String) As CLS_ReservacionesTCINFO
+    Public Overloads Function [GetEntityObjectByResID](ByVal ResID_Value As String) As CLS_ReservacionesTCINFO
         ' Looks up one reservation by the channel's reservation id stored in ResID_Value. It needs
         ' its own name because a String overload of GetEntityObject already exists for UniqueId,
         ' and two overloads cannot differ only by parameter name. The other lookups' rules apply:
