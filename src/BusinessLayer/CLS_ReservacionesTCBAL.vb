@@ -2014,7 +2014,7 @@ Public Class CLS_ReservacionesTCBAL
     ''' Same sum as GetEnhancementsTotal, keyed by ResID_Value. No enhancements or a loop error give
     ''' 0.0.
     ''' </summary>
-    Public Function GetEnhancementsTotal2(ResID_Value As String) As Double
+    Public Function GetEnhancementsTotalByResID(ResID_Value As String) As Double
         Dim EnhancementsBAL As New CLS_EnhancementsTCBAL
         Dim Enhancements As List(Of CLS_EnhancementsTCINFO) = EnhancementsBAL.GetEnhancements(ResID_Value)
         Dim total As Double = 0.0
