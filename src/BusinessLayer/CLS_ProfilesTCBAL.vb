@@ -52,11 +52,11 @@ Namespace BusinessLayer
             End Try
         End Function
 
-        Public Function GetProfiles2(ResId As String) As CLS_ProfilesTCINFO
+        Public Function GetProfile(ResId As String) As CLS_ProfilesTCINFO
             Try
-                Return m_EntityObjectDAL.GetProfile2(ResId)
+                Return m_EntityObjectDAL.GetProfile(ResId)
             Catch ex As Exception
-                Throw BookError("CLS_ProfilesTCBAL.GetProfiles2", ex)
+                Throw BookError("CLS_ProfilesTCBAL.GetProfile", ex)
             End Try
         End Function
 #End Region

@@ -1432,7 +1432,7 @@ Public Class CLS_ReservacionesTCBAL
             Dim Formp As String = ""
             ' The profile is looked up by ResID_Value. Only a company profile (type "4") fills
             ' Formpada.
-            CIProfile = profileBal.GetProfiles2(.ResID_Value)
+            CIProfile = profileBal.GetProfile(.ResID_Value)
             If Not IsNothing(CIProfile) AndAlso CIProfile.Id > 0 Then
                 Select Case CIProfile.ProfileType
                     Case "4" 'Compañias 

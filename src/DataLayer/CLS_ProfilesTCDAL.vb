@@ -227,7 +227,7 @@ Namespace DataLayer
         ''' Returns the first live profile of a reservation with only Id, CompanyName and
         ''' ProfileType filled. It returns an empty object when none is found.
         ''' </summary>
-        Public Function GetProfile2(ByVal ResId As String) As EntityObjects.CLS_ProfilesTCINFO
+        Public Function GetProfile(ByVal ResId As String) As EntityObjects.CLS_ProfilesTCINFO
             Try
                 'Obtiene el título de la tabla encabezado del Libro
                 Dim HeaderTable As String = eBOOK.DataLayer.Functions.GetHeaderTableName(BookName, PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
