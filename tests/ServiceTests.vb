@@ -64,12 +64,20 @@ Public Class ServiceTests
         Loop_.Start()
     End Sub
 
+    ''' <summary>The loop writes the message log on its own thread while this one reads it, so a read
+    ''' that meets a write ("Collection was modified") is tried again.</summary>
     Private Shared Sub WaitFor(done As Func(Of Boolean), seconds As Integer)
         Dim limit = Now.AddSeconds(seconds)
-        While Not done() AndAlso Now < limit
+        Dim ok = False
+        Do
+            Try
+                ok = done()
+            Catch ex As InvalidOperationException
+            End Try
+            If ok OrElse Now >= limit Then Exit Do
             Thread.Sleep(200)
-        End While
-        Assert.True(done(), "timed out")
+        Loop
+        Assert.True(ok, "timed out")
     End Sub
 
     Private Function Pending() As Integer
